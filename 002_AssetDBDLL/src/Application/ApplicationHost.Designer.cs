@@ -3,7 +3,7 @@ using System.ComponentModel;
 using System.Diagnostics;
 using Microsoft.VisualBasic.ApplicationServices;
 using Microsoft.VisualBasic.CompilerServices;
-namespace Application
+namespace AssetDBDLL.Application
 {
 	[GeneratedCode("MyTemplate", "8.0.0.0")]
 	[EditorBrowsable(EditorBrowsableState.Never)]

@@ -3,7 +3,7 @@ using Microsoft.VisualBasic.CompilerServices;
 using System.CodeDom.Compiler;
 using System.ComponentModel;
 using System.Diagnostics;
-namespace Devices
+namespace AssetDBDLL.Devices
 {
 	[GeneratedCode("MyTemplate", "8.0.0.0")]
 	[EditorBrowsable(EditorBrowsableState.Never)]

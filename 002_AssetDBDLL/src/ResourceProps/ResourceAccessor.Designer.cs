@@ -5,7 +5,7 @@ using System.Globalization;
 using System.Resources;
 using Microsoft.VisualBasic.CompilerServices;
 using Microsoft.VisualBasic;
-namespace ResourceProps
+namespace AssetDBDLL.ResourceProps
 {
 	[HideModuleName]
 	[DebuggerNonUserCode]

@@ -12,16 +12,16 @@ using Microsoft.VisualBasic.MyServices;
 using Microsoft.VisualBasic.MyServices.Internal;
 #pragma warning disable 1591
 using AssetDBDLL;
-namespace Services
+namespace AssetDBDLL.Services
 {
 	[StandardModule]
 	[HideModuleName]
 	[GeneratedCode("MyTemplate", "8.0.0.0")]
 	internal sealed class ServiceProviders
 	{
-		private readonly static ThreadSafeObjectProvider<global::Devices.ComputerHost> 
+		private readonly static ThreadSafeObjectProvider<global::AssetDBDLL.Devices.ComputerHost> 
 			computerProvider;
-		private readonly static ThreadSafeObjectProvider<global::Application.ApplicationHost> 
+		private readonly static ThreadSafeObjectProvider<global::AssetDBDLL.Application.ApplicationHost> 
 			applicationProvider;
 		private readonly static ThreadSafeObjectProvider<global::Microsoft.VisualBasic.ApplicationServices.User> 
 			userProvider;
@@ -31,16 +31,16 @@ namespace Services
 		static ServiceProviders()
 		{
 			computerProvider = 
-				new ThreadSafeObjectProvider<global::Devices.ComputerHost>();
+				new ThreadSafeObjectProvider<global::AssetDBDLL.Devices.ComputerHost>();
 			applicationProvider = 
-				new ThreadSafeObjectProvider<global::Application.ApplicationHost>();
+				new ThreadSafeObjectProvider<global::AssetDBDLL.Application.ApplicationHost>();
 			userProvider = 
 				new ThreadSafeObjectProvider<global::Microsoft.VisualBasic.ApplicationServices.User>();
 			webServicesProvider = 
 				new ThreadSafeObjectProvider<WebServiceGroup>();
 		}
 		[HelpKeyword("My.Computer")]
-		internal static global::Devices.ComputerHost Computer
+		internal static global::AssetDBDLL.Devices.ComputerHost Computer
 		{
 			[DebuggerHidden]
 			get
@@ -49,7 +49,7 @@ namespace Services
 			}
 		}
 		[HelpKeyword("My.Application")]
-		internal static global::Application.ApplicationHost Application
+		internal static global::AssetDBDLL.Application.ApplicationHost Application
 		{
 			[DebuggerHidden]
 			get

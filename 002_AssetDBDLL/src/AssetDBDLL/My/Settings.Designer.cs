@@ -15,7 +15,7 @@ namespace AssetDBDLL.My
 		public static MySettings Default => defaultInstance;
 	}
 }
-namespace Shortcuts
+namespace AssetDBDLL.Shortcuts
 {
 	[global::Microsoft.VisualBasic.CompilerServices.StandardModule]
 	[global::Microsoft.VisualBasic.HideModuleName]
