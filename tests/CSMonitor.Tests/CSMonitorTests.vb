@@ -1,0 +1,25 @@
+Imports System.IO
+Imports System.Reflection
+Imports Xunit
+
+Public Class CSMonitorTests
+
+    ' A tick reads the whole drop file into the queue, deletes the file and hands the first name on to a scan.
+    <Fact>
+    Public Sub TickQueuesTheNamesOfTheDropFileAndStartsTheFirst()
+        Dim DropFile As String = Path.Combine(Path.GetTempPath(), "csmonitor-drop-" & Guid.NewGuid().ToString("N") & ".txt")
+        File.WriteAllLines(DropFile, {"PC1", "PC2", "PC3"})
+        Dim Monitor As New Global.CSMonitor.CSMonitor
+        Dim Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim Queue As New ArrayList
+        GetType(Global.CSMonitor.CSMonitor).GetField("FilePath", Flags).SetValue(Monitor, DropFile)
+        GetType(Global.CSMonitor.CSMonitor).GetField("xArr", Flags).SetValue(Monitor, Queue)
+        GetType(Global.CSMonitor.CSMonitor).GetField("MaxSimultaneousScans", Flags).SetValue(Monitor, 10)
+
+        GetType(Global.CSMonitor.CSMonitor).GetMethod("TimerTick", Flags).Invoke(Monitor, {Nothing, Nothing})
+
+        Assert.False(File.Exists(DropFile))
+        Assert.Equal({"PC2", "PC3"}, Queue.Cast(Of String)().ToArray())
+    End Sub
+
+End Class
