@@ -1538,6 +1538,7 @@ Module modMachineInfo
         Dim Scan As New ScanDetails
 
         Scan.Computer = UCase(Computer)
+        Scan.UserOnly = UserOnly
         Scan.UserName = ""
         Scan.OperatingSystem = ""
         Dim PingSender As New Net.NetworkInformation.Ping()
@@ -1625,7 +1626,7 @@ Module modMachineInfo
                             '
                             If InStr(xHostName, ".") = 0 Then
                                 'if we still have nothing - then try with WMI :)
-                                xHostName = Scan.Computer & "." & UCase(GetWMIDomainName(Scan.Computer, Scan))
+                                xHostName = UCase(GetWMIDomainName(Scan.Computer, Scan))
                                 '
                                 If xHostName.Length > 0 Then xHostName = UCase(Scan.Computer) & "." & UCase(xHostName)
                             End If
@@ -2056,7 +2057,7 @@ RemoteServiceDone:
                 Else
                     EventLog.WriteEntry("AssetDB - MachineInfo", filetocheck & " is different to the server version." & vbCrLf & "Local Version=" & sversion & vbCrLf & "Remote Version=" & cversion)
                     Try
-                        StopService(Computer, "CSAssetDBScanner", False)
+                        StopService(Computer, "AssetDB Service", False)
                     Catch ex As Exception
                     End Try
                     Thread.Sleep(8000)
@@ -2065,7 +2066,7 @@ RemoteServiceDone:
                     Catch ex As Exception
                     End Try
                     Try
-                        StartService(Computer, "CSAssetDBScanner", Nothing)
+                        StartService(Computer, "AssetDB Service", Nothing)
                     Catch ex As Exception
                     End Try
                     EventLog.WriteEntry("AssetDB - MachineInfo", filetocheck & " downloaded from server.")
@@ -2074,9 +2075,9 @@ RemoteServiceDone:
             Else
                 EventLog.WriteEntry("AssetDB - MachineInfo", filetocheck & " does not exist, downloading from server")
 
-                StopService("", "CSAssetDBScanner", False)
+                StopService("", "AssetDB Service", False)
                 SaveSQLFile(filetocheck, Filename)
-                StartService("", "CSAssetDBScanner", Nothing)
+                StartService("", "AssetDB Service", Nothing)
                 EventLog.WriteEntry("AssetDB - MachineInfo", filetocheck & " downloaded from server.")
             End If
         Catch ex As Exception
@@ -2401,7 +2402,7 @@ RemoteServiceDone:
                 '
                 NetAdapter.Description = objItem("Description")
                 NetAdapter.DHCPEnabled = objItem("DHCPEnabled")
-                NetAdapter.Speed = NetworkLinkSpeed((NetAdapter.IPAddress), (NetAdapter.Description))
+                NetAdapter.Speed = NetworkLinkSpeed((Scan.IPAddress), (NetAdapter.Description))
                 '
                 If NetAdapter.IPAddress <> "" Then
                     If GetSQLField(Scan.Computer, "SELECT COUNT(Computer) FROM NetworkAdapters WHERE (Computer = N'" & DoubleQuoteIt(Scan.Computer) & "') AND (MacAddress = N'" & DoubleQuoteIt(NetAdapter.MACAddress) & "')") = 1 Then
@@ -2507,7 +2508,7 @@ L0:
                               ByVal Hive As RegistryHive, _
                               ByVal SubKey As String, _
                               ByVal Value As String, _
-                              ByVal Scanning As Boolean, ByVal IPAddress As String, ByVal Scan As ScanDetails) As String
+                              Optional ByVal Scanning As Boolean = False, Optional ByVal IPAddress As String = "", Optional ByVal Scan As ScanDetails = Nothing) As String
         Dim RegKey As RegistryKey
         '
         Dim sKey As String = ""
@@ -2845,7 +2846,7 @@ L0:
         Dim xCom() As String
         xCom = Split(Community, ";")
         '
-        If UBound(xCom) > 0 Then
+        If UBound(xCom) >= 0 Then
             For NetInterface = 0 To UBound(xCom)
                 '                ' see if there is a Linux device
                 Dim r As SNMPWalkResult

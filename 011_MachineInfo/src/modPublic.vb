@@ -201,7 +201,7 @@ Module modPublic
     ''' Type 1 advances main progress and type 2 advances software progress. Passing Complete
     ''' reports 100 straight away.
     ''' </summary>
-    Public Sub AddProgress(ByVal Scan As modMachineInfo.ScanDetails, ByVal ValToAdd As Double, ByVal Complete As Boolean, ByVal Type As Integer)
+    Public Sub AddProgress(ByVal Scan As modMachineInfo.ScanDetails, ByVal ValToAdd As Double, Optional ByVal Complete As Boolean = False, Optional ByVal Type As Integer = 2)
         On Error Resume Next
 
         If Complete = True Then

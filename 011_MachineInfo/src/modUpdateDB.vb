@@ -17,7 +17,7 @@ Module modUpdateDB
                 CheckChangedString(SafeDataItem(rsDB, "Manufacturer"), Scan.Manufacturer, "Manufacturer changed ", Scan)
                 CheckChangedString(SafeDataItem(rsDB, "Model"), Scan.Model, "Model changed ", Scan)
                 CheckChangedString(SafeDataItem(rsDB, "Domain"), Scan.Domain, "Domain changed ", Scan)
-                CheckChangedString(SafeDataItem(rsDB, "BootDevice"), Scan.BootDevice, "Boot Device changed ", Scan)
+                CheckChangedString(SafeDataItem(rsDB, "Boot Device"), Scan.BootDevice, "Boot Device changed ", Scan)
                 CheckChangedString(SafeDataItem(rsDB, "Description"), Scan.Description, "Description changed ", Scan)
                 CheckChangedString(SafeDataItem(rsDB, "OS"), Scan.OperatingSystem, "Operating System changed ", Scan)
                 CheckChangedString(SafeDataItem(rsDB, "Service Pack"), Scan.ServicePack, "Service Pack changed ", Scan)
@@ -46,13 +46,13 @@ Module modUpdateDB
         Dim s As String
         If DB = Current Then Exit Sub
         If DB = "" Then
-            s = "Update Asset Set History ='" & DoubleQuoteIt(SQLRecordArray(92) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from nothing to " & Current & "^") & "' WHERE Computer='" & DoubleQuoteIt(Scan.Computer) & "'"
+            s = "Update Asset Set History ='" & DoubleQuoteIt(AssetHistory(Scan) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from nothing to " & Current & "^") & "' WHERE Computer='" & DoubleQuoteIt(Scan.Computer) & "'"
         ElseIf Current = 0 Then
             ' A current value of 0 is logged as "To nothing". Str puts a leading space before
             ' positive numbers, so 512 gives "from  512" with two spaces.
-            s = "Update Asset Set History ='" & DoubleQuoteIt(SQLRecordArray(92) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from " & Str(DB) & " To nothing^") & "' WHERE Computer='" & DoubleQuoteIt(Scan.Computer) & "'"
+            s = "Update Asset Set History ='" & DoubleQuoteIt(AssetHistory(Scan) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from " & Str(DB) & " To nothing^") & "' WHERE Computer='" & DoubleQuoteIt(Scan.Computer) & "'"
         Else
-            s = "Update Asset Set History ='" & DoubleQuoteIt(SQLRecordArray(92) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from " & Str(DB) & " To " & Current & "^") & "' WHERE Computer='" & DoubleQuoteIt(Scan.Computer) & "'"
+            s = "Update Asset Set History ='" & DoubleQuoteIt(AssetHistory(Scan) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from " & Str(DB) & " To " & Current & "^") & "' WHERE Computer='" & DoubleQuoteIt(Scan.Computer) & "'"
         End If
         AssetCommand(s, Scan)
     End Sub
@@ -67,17 +67,24 @@ Module modUpdateDB
         If DB = Current Then Exit Sub
         Debug.Print(DB)
         If DB.Length = 0 Then
-            ' The new History is SQLRecordArray(92) with one entry appended, shaped
+            ' The new History is AssetHistory(Scan) with one entry appended, shaped
             ' "yyyy-MM-dd~Model changed from nothing To X^". WhatItIs ends in a space so the words
             ' join, and "^" closes each entry.
-            s = "Update Asset Set History = '" & DoubleQuoteIt(SQLRecordArray(92) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from nothing To " & Current & "^") & "' where computer ='" & DoubleQuoteIt(Scan.Computer) & "'"
+            s = "Update Asset Set History = '" & DoubleQuoteIt(AssetHistory(Scan) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from nothing To " & Current & "^") & "' where computer ='" & DoubleQuoteIt(Scan.Computer) & "'"
         ElseIf Current = "" Then
-            s = "Update Asset Set History ='" & DoubleQuoteIt(SQLRecordArray(92) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from " & DB & " To nothing^") & "' where computer ='" & DoubleQuoteIt(Scan.Computer) & "'"
+            s = "Update Asset Set History ='" & DoubleQuoteIt(AssetHistory(Scan) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from " & DB & " To nothing^") & "' where computer ='" & DoubleQuoteIt(Scan.Computer) & "'"
         Else
-            s = "Update Asset Set History ='" & DoubleQuoteIt(SQLRecordArray(92) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from " & DB & " To " & Current & "^") & "' where computer ='" & DoubleQuoteIt(Scan.Computer) & "'"
+            s = "Update Asset Set History ='" & DoubleQuoteIt(AssetHistory(Scan) & Format(Now, "yyyy-MM-dd") & "~" & WhatItIs & "from " & DB & " To " & Current & "^") & "' where computer ='" & DoubleQuoteIt(Scan.Computer) & "'"
         End If
         AssetCommand(s, Scan)
     End Sub
+
+    ''' <summary>
+    ''' The History stored now, so each note is appended to the notes written before it.
+    ''' </summary>
+    Private Function AssetHistory(ByVal Scan As ScanDetails) As String
+        Return GetSQLField(Scan.Computer, "Select History from Asset where Computer='" & DoubleQuoteIt(Scan.Computer) & "'")
+    End Function
 
 #End Region
 #Region "Update DB Routines"
@@ -123,9 +130,9 @@ Module modUpdateDB
         If Scan.ServicePack.Length > 50 Then Scan.ServicePack = Scan.ServicePack.Substring(0, 50)
         If Scan.OSVersion.Length > 50 Then Scan.OSVersion = Scan.OSVersion.Substring(0, 50)
         If Scan.Processor1.Length > 100 Then Scan.Processor1 = Scan.Processor1.Substring(0, 100)
-        If Scan.Processor2.Length > 100 Then Scan.Processor1 = Scan.Processor2.Substring(0, 100)
-        If Scan.Processor3.Length > 100 Then Scan.Processor1 = Scan.Processor3.Substring(0, 100)
-        If Scan.Processor4.Length > 100 Then Scan.Processor1 = Scan.Processor4.Substring(0, 100)
+        If Scan.Processor2.Length > 100 Then Scan.Processor2 = Scan.Processor2.Substring(0, 100)
+        If Scan.Processor3.Length > 100 Then Scan.Processor3 = Scan.Processor3.Substring(0, 100)
+        If Scan.Processor4.Length > 100 Then Scan.Processor4 = Scan.Processor4.Substring(0, 100)
         If Scan.CountryCode.Length > 5 Then Scan.CountryCode = Scan.CountryCode.Substring(0, 5)
         If Scan.WindowsDirectory.Length > 30 Then Scan.WindowsDirectory = Scan.WindowsDirectory.Substring(0, 30)
         If Scan.BIOS.Length > 50 Then Scan.BIOS = Scan.BIOS.Substring(0, 50)
