@@ -38,18 +38,18 @@ Public Class ClassDirectory
                                 ' Each nested level is handled by this recursive call, with
                                 ' SubFolders passed through unchanged.
                                 Call Me.CopyDirectory(Computer, SourcePath & "\" & DestinationDirectory, DestinationPath & "\" & DestinationDirectory, SubFolders)
-                                _Files = System.IO.Directory.GetFiles(SourcePath, "*.*", System.IO.SearchOption.TopDirectoryOnly)
-                                For Each _File In _Files
-                                    ' A failed copy is skipped silently, so the remaining files
-                                    ' are still attempted.
-                                    Try
-                                        RaiseEvent DirectoryProgress(Computer, "Copying File : " & _File & " : " & "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), Color.LightBlue)
-                                        ' The True argument overwrites a file that already exists
-                                        ' at the destination.
-                                        System.IO.File.Copy(_File, "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), True)
-                                    Catch _ex As Exception
-                                    End Try
-                                Next
+                            Next
+                            _Files = System.IO.Directory.GetFiles(SourcePath, "*.*", System.IO.SearchOption.TopDirectoryOnly)
+                            For Each _File In _Files
+                                ' A failed copy is skipped silently, so the remaining files
+                                ' are still attempted.
+                                Try
+                                    RaiseEvent DirectoryProgress(Computer, "Copying File : " & _File & " : " & "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), Color.LightBlue)
+                                    ' The True argument overwrites a file that already exists
+                                    ' at the destination.
+                                    System.IO.File.Copy(_File, "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), True)
+                                Catch _ex As Exception
+                                End Try
                             Next
                         Else
                             _Files = System.IO.Directory.GetFiles(SourcePath, "*.*", System.IO.SearchOption.TopDirectoryOnly)
@@ -98,8 +98,9 @@ Public Class ClassDirectory
         Try
             ' InStrRev gives the 1-based position of the last "\", which as a 0-based Substring
             ' start begins just after it. For "C:\App\a.txt" it returns 7, giving "a.txt". With no
-            ' "\" it returns 0 and the whole string comes back. A trailing "\" gives "".
-            Filename = File.Substring(InStrRev(File, "\"))
+            ' "\" it returns 0 and the whole string comes back. A trailing "\" gives "". A "/" counts as
+            ' well: Mono's GetFiles joins the file name with "/".
+            Filename = File.Substring(Math.Max(InStrRev(File, "\"), InStrRev(File, "/")))
         Catch _ex As Exception
         End Try
         GetFileName = Filename

@@ -13,8 +13,6 @@ Public Class ClassCopyFile
         Dim FileLength As Integer
         Dim FileX As System.IO.FileInfo = Nothing
         Try
-            ' On a local run CheckNetworkPath trims again, so "C:\a\b\f.txt" checks "C:\a" there,
-            ' not "C:\a\b".
             If CheckNetworkPath(GetFolderPart(FileDestination)) = True Then
                 If System.IO.File.Exists(FileSource) Then
                     FileX = New System.IO.FileInfo(FileSource)
@@ -75,7 +73,7 @@ Public Class ClassCopyFile
     Private Function CheckNetworkPath(ByVal FullPath As String) As Boolean
         Try
             If IsRunningOnLocal(Computer) = True Then
-                Dim DestinationPath As String = GetFolderPart(FullPath)
+                Dim DestinationPath As String = FullPath
                 If System.IO.Directory.Exists(DestinationPath) Then
                     EventLog.WriteEntry("AssetDB.Remote.Installer - Installation", "CheckNetworkPath : " & DestinationPath & " : Exists=True")
                     Return True
