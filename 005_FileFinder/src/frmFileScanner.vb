@@ -72,9 +72,9 @@ Public Class frmFileScanner
             ' Therefore create the HTML file.
             Excel = False
             sb = New StringBuilder
-            ' The report goes to %TEMP%\JaltaTia\ under the converted start path with .html. Append
+            ' The report goes to %TEMP%\CSAssetDB\ under the converted start path with .html. Append
             ' is False, so an earlier report for the same path is overwritten.
-            sw = New StreamWriter(Environment.GetEnvironmentVariable("TEMP") & "\JaltaTia\" & SaveFileName & ".html", False)
+            sw = New StreamWriter(Environment.GetEnvironmentVariable("TEMP") & "\CSAssetDB\" & SaveFileName & ".html", False)
             sb.Append("<!DOCTYPE html PUBLIC ""-//W3C//DTD XHTML 1.0 Transitional//EN"" ""http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd"">" & vbCrLf)
             sb.Append("<html xmlns=""http://www.w3.org/1999/xhtml"">" & vbCrLf)
             sb.Append("<head>" & vbCrLf)
@@ -315,6 +315,7 @@ Public Class frmFileScanner
         ' __server_share.
         SaveFileName = Replace(InFileName, "\", "_")
         SaveFileName = Replace(SaveFileName, ":", "!")
+        SaveFileName = Replace(SaveFileName, "/", "_")
         Return SaveFileName
 
     End Function

@@ -59,9 +59,16 @@ Module modFileFinder
         ' ScanFiles calls itself through SetNodeText for every subfolder. Only the outer call
         ' passes First = True.
         On Error Resume Next
-        frmFileScanner.ToolStripStatusLabel1.Text = "Scanning " & Drive
+        TreeView.Invoke(New Action(Of TreeView, String)(AddressOf SetStatus), TreeView, "Scanning " & Drive)
         Dim Dirs As Array = Directory.GetDirectories(Drive, "*.*", SearchOption.TopDirectoryOnly)
         Dim I As Integer
+
+        ' The start folder's own files are examined before its subfolders.
+        If First Then
+            For Each Pattern As String In Split(FileMatch, ";")
+                If Pattern.Length > 0 Then TestForFiles(Drive, Node, TreeView, Pattern)
+            Next
+        End If
 
         For I = 0 To Dirs.Length - 1
             ' Leaving the loop does not skip the First block below, so a stopped scan still saves
@@ -87,7 +94,7 @@ Module modFileFinder
             'Reset for next run
             Running = False
 
-            frmFileScanner.ToolStripStatusLabel1.Text = "Complete"
+            TreeView.Invoke(New Action(Of TreeView, String)(AddressOf SetStatus), TreeView, "Complete")
 
             oXL.displayalerts = False
             ' Saves to %TEMP%\CSAssetDB\<SaveFileName>.xls. The CSAssetDB folder must already
@@ -119,7 +126,7 @@ Module modFileFinder
         Dim p As Integer
         Dim FileStreamWriter As StreamWriter
 
-        With frmFileScanner
+        With CType(TreeView.FindForm, frmFileScanner)
 
             For p = 0 To Files.Length - 1
 
@@ -234,6 +241,11 @@ Module modFileFinder
 
         ScanFiles(NodeText, NewNode, TreeView, False, FileMatch)
 
+    End Sub
+
+    'Sets the status text on the form that shows the TreeView
+    Private Sub SetStatus(ByVal TreeView As TreeView, ByVal Text As String)
+        CType(TreeView.FindForm, frmFileScanner).ToolStripStatusLabel1.Text = Text
     End Sub
 
     'Sets the next Node File
