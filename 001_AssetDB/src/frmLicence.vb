@@ -363,7 +363,7 @@ Public Class frmLicence
         Catch ex As Exception
         End Try
         Dim SQLReader As SqlDataReader = Nothing
-        Dim strSQLConnectionstring As String = modSQL.GetConnectionString()
+        Dim strSQLConnectionstring As String = ConnectString
         Dim LastSoftwareInt As Integer = 0
         Dim SoftwareCount As Integer = 0
         Dim SoftwareInt As Integer

@@ -162,6 +162,7 @@ NextOne:        Next
         '//////////////////////////////////////////////////////////////////////
 
         'get the count for ignore list
+        SQLSelect = "SELECT COUNT(SoftwareName) FROM SoftwareList WHERE (ShowInReport = 0)"
         RSTAsset()
         If myDataReader.IsClosed = False Then
             If myDataReader.HasRows = True Then
@@ -174,6 +175,7 @@ NextOne:        Next
         End If
 
         'read off the entries we need to ignore
+        SQLSelect = "SELECT SoftwareName FROM SoftwareList WHERE (ShowInReport = 0)"
         RSTAsset()
         If myDataReader.IsClosed = False Then
             If myDataReader.HasRows = True Then
@@ -247,7 +249,7 @@ NextOne:        Next
         SBuilder.Append("<title>AssetDB - Software Report</title>" & vbCrLf)
         SBuilder.Append("</head>" & vbCrLf)
         SBuilder.Append("<body style=""font-size: 8pt; font-family: Verdana; background-color: #f0f8ff; text-align: center"">" & vbCrLf)
-        SBuilder.Append("<img src=""AssetDB.gif"" alt=""AssetDB"" style=""text-align: center"" />" & vbCrLf)
+        SBuilder.Append("<img src=""assetdb.gif"" alt=""AssetDB"" style=""text-align: center"" />" & vbCrLf)
         SBuilder.Append("<h2>Software Report</h2>" & vbCrLf)
         SBuilder.Append("<table border=""0"" width=""100%"">)")
         SBuilder.Append("<tr><td colspan=""2"">The information contained in this report is obtained from the database. The results may not be fully accurate due to computers missing from the database; out of date scans; or incorrect information for whatever reason. Therefore, this report can only be considered a guide to the software installed and should not be considered to constitute licencing compliance.<br />To update licence count details, use the 'Licence Management' section under the 'Administration' menu</td></tr>")
@@ -316,7 +318,7 @@ NextOne:        Next
                         SBuilder.Append("<title>AssetDB - Software Report</title>" & vbCrLf)
                         SBuilder.Append("</head>" & vbCrLf)
                         SBuilder.Append("<body style=""font-size: 8pt; font-family: Verdana; background-color: #f0f8ff; text-align: center"">" & vbCrLf)
-                        SBuilder.Append("<img src=""AssetDB.gif"" alt=""AssetDB"" style=""text-align: center"" />" & vbCrLf)
+                        SBuilder.Append("<img src=""assetdb.gif"" alt=""AssetDB"" style=""text-align: center"" />" & vbCrLf)
                         SBuilder.Append("<h2>Software Report</h2>" & vbCrLf)
                         SBuilder.Append("<table border=""0"" width=""100%"">" & vbCrLf)
                         SBuilder.Append("<tr><td colspan=""2"">The information contained in this report is obtained from the database. The results may not be fully accurate due to computers missing from the database; out of date scans; or incorrect information for whatever reason. Therefore, this report can only be considered a guide to the software installed and should not be considered to constitute licencing compliance.<br />To update licence count details, use the 'Licence Management' section under the 'Administration' menu</td></tr>" & vbCrLf)
@@ -544,7 +546,7 @@ NextLine:
             SBuilder.Append("<title>AssetDB - Software Report</title>" & vbCrLf)
             SBuilder.Append("</head>" & vbCrLf)
             SBuilder.Append("<body style=""font-size: 8pt; font-family: Verdana; background-color: #f0f8ff; text-align: center"">" & vbCrLf)
-            SBuilder.Append("<img src=""AssetDB.gif"" alt=""AssetDB"" style=""text-align: center"" />" & vbCrLf)
+            SBuilder.Append("<img src=""assetdb.gif"" alt=""AssetDB"" style=""text-align: center"" />" & vbCrLf)
             SBuilder.Append("<h2>Software Report" & Formx.txtComputer.Text & "</h2>" & vbCrLf)
             SBuilder.Append("<table border=""0"" width=""100%"">" & vbCrLf)
             SBuilder.Append("<tr><td colspan=""2"">The information contained in this report is obtained from the database. The results may not be fully accurate due to computers missing from the database; out of date scans; or incorrect information for whatever reason. Therefore, this report can only be considered a guide to the software installed and should not be considered to constitute licencing compliance.<br />To update licence count details, use the 'Licence Management' section under the 'Administration' menu</td></tr>")
@@ -659,7 +661,7 @@ NextLine:
         SBuilder.Append("<title>AssetDB - Software Report</title>" & vbCrLf)
         SBuilder.Append("</head>" & vbCrLf)
         SBuilder.Append("<body style=""font-size: 8pt; font-family: Verdana; background-color: #f0f8ff; text-align: center"">" & vbCrLf)
-        SBuilder.Append("<img src=""AssetDB.gif"" alt=""AssetDB"" style=""text-align: center"" />" & vbCrLf)
+        SBuilder.Append("<img src=""assetdb.gif"" alt=""AssetDB"" style=""text-align: center"" />" & vbCrLf)
         SBuilder.Append("<h2>Software Report" & Formx.txtComputer.Text & "</h2>" & vbCrLf)
         SBuilder.Append("<table border=""0"" width=""100%"">" & vbCrLf)
         SBuilder.Append("<tr><td colspan=""2"">The information contained in this report is obtained from the database. The results may not be fully accurate due to computers missing from the database; out of date scans; or incorrect information for whatever reason. Therefore, this report can only be considered a guide to the software installed and should not be considered to constitute licencing compliance.<br />To update licence count details, use the 'Licence Management' section under the 'Administration' menu</td></tr>" & vbCrLf)
@@ -861,7 +863,7 @@ Nextone2:
     Private Function GetLicenceCount(ByVal Program As String) As String
         On Error Resume Next
         'queries the database to tell the user about licence counts
-        SQLSelect = "SELECT *, SoftwareName From Licences WHERE (SoftwareName = '" & DoubleQuoteIt(Program) & "')"
+        SQLSelect = "SELECT SoftwareName, LicenceCount From SoftwareList WHERE (SoftwareName = '" & DoubleQuoteIt(Program) & "')"
         RSTAsset()
         If myDataReader.IsClosed = False Then
             If myDataReader.HasRows = True Then
