@@ -304,7 +304,7 @@ Public Class frmScanLogViewer
     Private Sub ClearGREENEntriesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearGREENEntriesToolStripMenuItem.Click
 
         On Error Resume Next
-        DeleteColouredEntries(Color.LightSeaGreen)
+        DeleteColouredEntries(Color.Aquamarine)
 
     End Sub
 
@@ -339,7 +339,7 @@ Public Class frmScanLogViewer
         Busy = True
         lvwErrors.BeginUpdate()
         Dim Item As ListViewItem
-        For Each Item In lvwErrors.Items
+        For Each Item In lvwErrors.Items.Cast(Of ListViewItem).ToArray
             If Item.BackColor = xColor Then
                 DeleteEntry(Item)
                 lvwErrors.Items.Remove(Item)
@@ -381,7 +381,7 @@ Public Class frmScanLogViewer
         Busy = True
 
         Dim Item As ListViewItem
-        For Each Item In lvwErrors.Items
+        For Each Item In lvwErrors.Items.Cast(Of ListViewItem).ToArray
             If Item.Selected = True Then DeleteEntry(Item)
         Next
 
@@ -402,8 +402,8 @@ Public Class frmScanLogViewer
         Busy = True
         Dim xDate As Date = CDate(Item.Text)
         ' Matches on all six columns, so every identical row in the table is removed together.
-        ' Time is formatted as yyyyMMdd HH:mm:ss, so it matches only to the second.
-        AssetCommand("delete from ErrorLog where Time ='" & Format(xDate, "yyyyMMdd HH:mm:ss") & "' AND Computer = '" & DoubleQuoteIt(Item.SubItems(1).Text) & "' AND IPAddress = '" & DoubleQuoteIt(Item.SubItems(2).Text) & "' AND Error = '" & DoubleQuoteIt(Item.SubItems(3).Text) & "' AND Description = '" & DoubleQuoteIt(Item.SubItems(4).Text) & "' AND Parameters ='" & DoubleQuoteIt(Item.SubItems(5).Text) & "'")
+        ' The list shows Time to the second, so any time within that second matches (rows keep milliseconds).
+        AssetCommand("delete from ErrorLog where Time >='" & Format(xDate, "yyyyMMdd HH:mm:ss") & "' AND Time <'" & Format(xDate.AddSeconds(1), "yyyyMMdd HH:mm:ss") & "' AND Computer = '" & DoubleQuoteIt(Item.SubItems(1).Text) & "' AND IPAddress = '" & DoubleQuoteIt(Item.SubItems(2).Text) & "' AND Error = '" & DoubleQuoteIt(Item.SubItems(3).Text) & "' AND Description = '" & DoubleQuoteIt(Item.SubItems(4).Text) & "' AND Parameters ='" & DoubleQuoteIt(Item.SubItems(5).Text) & "'")
         lvwErrors.Items.Remove(Item)
         Busy = False
 
