@@ -193,7 +193,7 @@ Module modSQL
     ''' Runs a command that returns no rows. It returns silently on empty SQL, on a failed server
     ''' check, or on any error outside the retry list. Errors never reach the caller.
     ''' </summary>
-    Sub AssetCommand(ByVal SQL As String)
+    Sub AssetCommand(ByVal SQL As String, ByVal ParamArray Values() As Object)
 
         If CheckSQLConnection() = False Then
             Exit Sub
@@ -245,6 +245,9 @@ Module modSQL
 
                     cmdNewInsert = New SqlCommand(SQL, Cn)
                     cmdNewInsert.CommandType = CommandType.Text
+                    For i As Integer = 0 To Values.Length - 1
+                        cmdNewInsert.Parameters.AddWithValue("@p" & i, Values(i))
+                    Next
 
                     If Cn.State <> ConnectionState.Open Then
                         Cn.Open()
@@ -360,8 +363,9 @@ Module modSQL
             ' becomes O''Neil.
             Dim bytes() As Byte = GetSQLFile("Select FileData from ClientFiles where Filename = '" & Replace(FileName, "'", "''") & "'")
             Dim fs As FileStream = Nothing
+            ' When no row matches, bytes is Nothing: this throws before the file is opened, and the error is logged.
+            If bytes Is Nothing Then Throw New Exception("No row in ClientFiles for " & FileName)
             fs = New FileStream(DestinationPath, FileMode.Create, FileAccess.Write)
-            ' When no row matches, bytes is Nothing, so this throws and the error is logged.
             fs.Write(bytes, 0, bytes.Length)
             fs.Close()
             fs.Dispose()

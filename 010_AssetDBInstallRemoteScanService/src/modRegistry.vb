@@ -34,10 +34,9 @@ Module modRegistry
             If Scanning = False Then
                 GetString = ""
             Else
-                ' Null-reference errors are never logged. The computer name is written to the
-                ' IPAddress column here.
+                ' Null-reference errors are never logged.
                 If Not Err.Description = "Object reference not set to an instance of an object." Then
-                    Call ReportScanError("", Computer, "Registry Key Error", Err.Description, Hive.ToString & "\" & SubKey & ":" & Value)
+                    Call ReportScanError(Computer, "", "Registry Key Error", Err.Description, Hive.ToString & "\" & SubKey & ":" & Value)
                 End If
                 GetString = ""
             End If
@@ -46,17 +45,17 @@ Module modRegistry
     End Function
     ''' <summary>
     ''' Errors inside are ignored, so logging never throws back to the caller. Over-long fields are
-    ''' cut to one character under the limit; a 2500-character Description keeps 1999.
+    ''' cut to the limit of their column.
     ''' </summary>
     Public Sub ReportScanError(ByVal Computer As String, ByVal IPAddress As String, ByVal Description As String, ByVal ErrorString As String, ByVal Parameters As String)
         On Error Resume Next
         ' Removes CR/LF pairs so the stored error text stays on one line.
         ErrorString = RemoveLineFeed(ErrorString)
-        If Computer.Length > 300 Then Computer = Computer.Substring(0, 299)
-        If IPAddress.Length > 50 Then IPAddress = IPAddress.Substring(0, 49)
-        If Description.Length > 2000 Then Description = Description.Substring(0, 1999)
-        If ErrorString.Length > 2000 Then ErrorString = ErrorString.Substring(0, 1999)
-        If Parameters.Length > 2000 Then Parameters = Parameters.Substring(0, 1999)
+        If Computer.Length > 300 Then Computer = Computer.Substring(0, 300)
+        If IPAddress.Length > 50 Then IPAddress = IPAddress.Substring(0, 50)
+        If Description.Length > 2000 Then Description = Description.Substring(0, 2000)
+        If ErrorString.Length > 2000 Then ErrorString = ErrorString.Substring(0, 2000)
+        If Parameters.Length > 2000 Then Parameters = Parameters.Substring(0, 2000)
         ' Every value is quote-doubled so it can sit inside a SQL string literal. The time is kept
         ' to the millisecond.
         Call SingleCommand("Insert into ErrorLog ([Time],[Computer],[IPAddress],[Error],[Description],[Parameters]) VALUES ('" & Format(Now, "yyyyMMdd HH:mm:ss:fff") & "','" & DoubleQuoteIt(Computer) & "','" & DoubleQuoteIt(IPAddress) & "','" & DoubleQuoteIt(Description) & "','" & DoubleQuoteIt(ErrorString) & "','" & DoubleQuoteIt(Parameters) & "')")
