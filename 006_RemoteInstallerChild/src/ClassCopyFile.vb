@@ -89,10 +89,10 @@ Public Class ClassCopyFile
     Private Function CheckNetworkPath(ByVal Directory As Object) As Boolean
         Try
             ' The last segment is dropped, so only the folder path is checked.
-            Dim ArrStr As String() = Split(Directory, "\")
+            Dim ArrStr As String() = Split(Replace(Directory, "/", "\"), "\")
             Dim sb As New StringBuilder
             For i As Integer = 0 To (ArrStr.Length - 2)
-                sb.Append("\" & ArrStr(i))
+                sb.Append(ArrStr(i) & "\")
             Next
 
             Return System.IO.Directory.Exists(sb.ToString)
