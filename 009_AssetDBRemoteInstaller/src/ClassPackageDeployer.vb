@@ -84,24 +84,26 @@ Public Class ClassPackageDeployer
 
             Case "Rescan using AssetDB Service"
                 RaiseEvent Progress(Computer, "Rescan using AssetDB Service", Color.LightBlue)
-                RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Computer).CreateSubKey("SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters").SetValue("ScanNow", "1")
+                RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Computer).CreateSubKey("SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters").SetValue("ScanNow", "1")
                 StartService("AssetDB Service")
 
             Case "Set Registry Key"
                 RaiseEvent Progress(Computer, "Setting Registry Key : " & M.RegistryHive & "\" & M.RegistrySubKey & "\" & M.RegistryItem & " = " & M.RegistryValue, Color.LightBlue)
+                'The type is a RegistryValueKind name; a multi string is split at ";" and binary is hex
                 Dim Kind As RegistryValueKind = RegistryValueKind.String
-                Select Case UCase(M.RegistryValueTye)
-                    Case "DWORD", "REG_DWORD" : Kind = RegistryValueKind.DWord
-                    Case "QWORD", "REG_QWORD" : Kind = RegistryValueKind.QWord
-                    Case "EXPANDSTRING", "REG_EXPAND_SZ" : Kind = RegistryValueKind.ExpandString
-                End Select
-                Dim Key As RegistryKey = RegistryKey.OpenRemoteBaseKey(GetHive(M.RegistryHive), Computer).CreateSubKey(M.RegistrySubKey)
-                Key.SetValue(M.RegistryItem, M.RegistryValue, Kind)
+                If M.RegistryValueTye <> "" Then Kind = [Enum].Parse(GetType(RegistryValueKind), M.RegistryValueTye, True)
+                Dim Value As Object = M.RegistryValue
+                If Kind = RegistryValueKind.DWord Then Value = CInt(M.RegistryValue)
+                If Kind = RegistryValueKind.QWord Then Value = CLng(M.RegistryValue)
+                If Kind = RegistryValueKind.MultiString Then Value = Split(M.RegistryValue, ";")
+                If Kind = RegistryValueKind.Binary Then Value = Enumerable.Range(0, Len(M.RegistryValue) \ 2).Select(Function(i) Convert.ToByte(M.RegistryValue.Substring(i * 2, 2), 16)).ToArray
+                Dim Key As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(GetHive(M.RegistryHive), Computer).CreateSubKey(M.RegistrySubKey)
+                Key.SetValue(M.RegistryItem, Value, Kind)
                 Key.Close()
 
             Case "Delete Registry Subkey Tree"
                 RaiseEvent Progress(Computer, "Deleting Registry Subkey Tree : " & M.RegistryHive & "\" & M.RegistrySubKey, Color.LightBlue)
-                RegistryKey.OpenRemoteBaseKey(GetHive(M.RegistryHive), Computer).DeleteSubKeyTree(M.RegistrySubKey, False)
+                RemoteRegistryKey.OpenRemoteBaseKey(GetHive(M.RegistryHive), Computer).DeleteSubKeyTree(M.RegistrySubKey, False)
 
             Case "Stop Remote Running Program", "Stop Remote Running Process(es)"
                 RaiseEvent Progress(Computer, "Stopping Process(es) : " & M.FileName, Color.LightBlue)
@@ -111,9 +113,9 @@ Public Class ClassPackageDeployer
 
             Case "Stop Remote Service"
                 RaiseEvent Progress(Computer, "Stopping Service : " & M.Arguments, Color.LightBlue)
-                Dim Service As New ServiceController(M.Arguments, Computer)
+                Dim Service As New RemoteServiceController(M.Arguments, Computer)
                 If Service.Status <> ServiceControllerStatus.Stopped Then Service.Stop()
-                Service.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 1, 0))
+                WaitForStatus(Service, ServiceControllerStatus.Stopped, 60)
 
             Case "Delete Remote Service"
                 RaiseEvent Progress(Computer, "Deleting Service : " & M.Arguments, Color.LightBlue)
@@ -180,8 +182,8 @@ Public Class ClassPackageDeployer
                 If CInt(Result("ReturnValue")) <> 0 Then Throw New Exception("Error creating service : " & Result("ReturnValue"))
                 StartService(Name)
                 If M.WaitForProgramCompletion Then
-                    Dim Service As New ServiceController(Name, Computer)
-                    Service.WaitForStatus(ServiceControllerStatus.Stopped)
+                    Dim Service As New RemoteServiceController(Name, Computer)
+                    WaitForStatus(Service, ServiceControllerStatus.Stopped, Integer.MaxValue)
                     RaiseEvent Progress(Computer, "Program has completed", Color.LightBlue)
                 End If
                 DeleteService(Name)
@@ -217,9 +219,17 @@ Public Class ClassPackageDeployer
     End Function
 
     Private Sub StartService(ByVal Name As String)
-        Dim Service As New ServiceController(Name, Computer)
+        Dim Service As New RemoteServiceController(Name, Computer)
         If Service.Status <> ServiceControllerStatus.Running Then Service.Start()
-        Service.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 1, 0))
+        WaitForStatus(Service, ServiceControllerStatus.Running, 60)
+    End Sub
+
+    Private Sub WaitForStatus(ByVal Service As RemoteServiceController, ByVal Status As ServiceControllerStatus, ByVal Seconds As Integer)
+        For Second As Integer = 1 To Seconds
+            If Service.Status = Status Then Exit Sub
+            Threading.Thread.Sleep(1000)
+        Next
+        Throw New Exception("Service " & Service.ServiceName & " is not " & Status.ToString & " after " & Seconds & " seconds")
     End Sub
 
     Private Sub DeleteService(ByVal Name As String)
