@@ -26,7 +26,7 @@ Public Class frmSNMPCommunities
         Dim X As Short
         lstCommunities.Items.Clear()
         ' Key and value name must match SaveCommunities.
-        Dim sCommunities As String = modRegistry.GetString("", Microsoft.Win32.RegistryHive.CurrentUser, "Software\Examplesoft\AssetDB", "SNMPCommunities", False)
+        Dim sCommunities As String = modRegistry.GetString("", Microsoft.Win32.RegistryHive.CurrentUser, "Software\Compulsion\AssetDB", "SNMPCommunities", False)
         ' Entries are stored joined by ";", so a name containing ";" reloads as several entries.
         Dim sSplit() As String = Split(sCommunities, ";")
         For X = 0 To UBound(sSplit)
@@ -44,6 +44,6 @@ Public Class frmSNMPCommunities
         ' Drops the trailing ";". With an empty list this throws, Resume Next skips it, and an
         ' empty string is saved.
         sCommunities = sCommunities.Substring(0, sCommunities.Length - 1)
-        modRegistry.SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "Software\Examplesoft\AssetDB", "SNMPCommunities", sCommunities)
+        modRegistry.SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "Software\Compulsion\AssetDB", "SNMPCommunities", sCommunities)
     End Sub
 End Class

@@ -21,7 +21,7 @@ Module modCheckLoggedOnUsersProxySettings
 
         Try
             ' GET THE USERS SID
-            objHKCU = RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
+            objHKCU = RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
             arrSubkeys = objHKCU.GetSubKeyNames()
             For Each subkey As String In arrSubkeys
 
@@ -61,7 +61,7 @@ Module modCheckLoggedOnUsersProxySettings
 
         Try
 
-            objSubKey = RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer).OpenSubKey(User & "\" & Name, False)
+            objSubKey = RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer).OpenSubKey(User & "\" & Name, False)
             If objSubKey IsNot Nothing Then
                 Return True
             End If
@@ -80,7 +80,7 @@ Module modCheckLoggedOnUsersProxySettings
         Dim strValue As String = ""
 
         Try
-            objSubkey = RegistryKey.OpenRemoteBaseKey(Hive, Computer).OpenSubKey(SubKey, False)
+            objSubkey = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer).OpenSubKey(SubKey, False)
             If objSubkey IsNot Nothing Then
 
                 strValue = objSubkey.GetValue(Value, "")

@@ -20,7 +20,7 @@ Module modEncryption
         ProtectedBytes = Protect(PlainBytes)
 
         ' Store the protected data in the current user's registry
-        RegKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, "").CreateSubKey(SubKey, RegistryKeyPermissionCheck.ReadWriteSubTree)
+        RegKey = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, "").CreateSubKey(SubKey, RegistryKeyPermissionCheck.ReadWriteSubTree)
         RegKey.SetValue(Key, ProtectedBytes)
 
     End Sub
@@ -33,7 +33,7 @@ Module modEncryption
         Dim PlainBytes() As Byte
 
         ' Read the protected data from the current user's registry
-        Dim RegKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, "").OpenSubKey(SubKey, False)
+        Dim RegKey As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, "").OpenSubKey(SubKey, False)
         If RegKey IsNot Nothing Then
             ProtectedBytes = DirectCast(RegKey.GetValue(Key, ""), Byte())
         End If

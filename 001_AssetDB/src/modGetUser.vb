@@ -47,7 +47,7 @@ Module modGetUser
                 ' IF WE GET NO USERNAME BACK FROM EXPLORER
             End Try
 
-            Dim key As RegistryKey = RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
+            Dim key As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
 
             Dim key1 As RegistryKey = key.OpenSubKey("")
             SIDS = key1.GetSubKeyNames()
@@ -69,7 +69,7 @@ Module modGetUser
 
                 Try
 
-                    Dim key2 As RegistryKey = RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
+                    Dim key2 As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
 
                     ' A SID without Volatile Environment leaves key3 Nothing. The next call then
                     ' throws, and the outer Catch moves on to the next SID.

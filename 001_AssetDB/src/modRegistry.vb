@@ -6,7 +6,7 @@ Module modRegistry
         Dim Temp As Object
         Try
 
-            Dim BaseKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(Hive, Computer)
+            Dim BaseKey As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer)
             Dim KeyRef As RegistryKey
             KeyRef = BaseKey.OpenSubKey(SubKey, False)
 
@@ -54,7 +54,7 @@ Module modRegistry
 
         Try
 
-            Dim BaseKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(Hive, Computer)
+            Dim BaseKey As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer)
             Dim ObjRef As RegistryKey = BaseKey.CreateSubKey(Subkey, RegistryKeyPermissionCheck.ReadWriteSubTree)
             ObjRef.SetValue(KeyName, Value)
 
@@ -70,7 +70,7 @@ Module modRegistry
 
         Try
 
-            Dim BaseKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(Hive, Computer)
+            Dim BaseKey As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer)
             Dim ObjRef As RegistryKey = BaseKey.CreateSubKey(Subkey, RegistryKeyPermissionCheck.ReadWriteSubTree)
             ObjRef.SetValue(KeyName, Value, RegistryValueKind.DWord)
 
@@ -87,7 +87,7 @@ Module modRegistry
         Dim ObjKey As RegistryKey = Nothing
         Try
 
-            ObjKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Computer).OpenSubKey(Key, True)
+            ObjKey = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Computer).OpenSubKey(Key, True)
             If ObjKey Is Nothing Then
                 'registry access endabled = false
                 Return False

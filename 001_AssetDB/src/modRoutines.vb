@@ -599,7 +599,7 @@ DeletePrinterError:
             ' HKEY_USERS is opened on the remote machine, which needs the Remote Registry service
             ' there. Any failure lands in the Catch and leaves the list with whatever rows were
             ' already added.
-            reg = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
+            reg = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
             reg = reg.OpenSubKey("", False)
             If Not reg Is Nothing Then
 
@@ -627,7 +627,7 @@ DeletePrinterError:
                             ''but while summary information is fine for the workstation itself, for more information about other users, we must
                             ''revert to viewing the information in the HKEY_USERS hive. In this case, however, we want to analyse the []\Network registry key.
 
-                            reg2 = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
+                            reg2 = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
                             ' The subkey names under Network are the drive letters, for example
                             ' "S". Each one holds the UNC path in RemotePath.
                             reg2 = reg2.OpenSubKey(ThisSID & "\Network", False) 'Opens the network subkey which might not exist.
@@ -673,7 +673,7 @@ DeletePrinterError:
         Dim reg As Microsoft.Win32.RegistryKey = Nothing
 
         Try
-            reg = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
+            reg = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
             reg = reg.OpenSubKey(Key, False)
             If Not reg Is Nothing Then
                 Return True

@@ -149,7 +149,7 @@ Module modScanForUsers
             Catch ex As Exception
 
             End Try
-            Dim rk As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
+            Dim rk As Microsoft.Win32.RegistryKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
             Dim http As Microsoft.Win32.RegistryKey = rk.OpenSubKey("")
             cKeys = http.GetSubKeyNames()
             For ii = 0 To cKeys.Length - 1
@@ -166,7 +166,7 @@ Module modScanForUsers
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths
                 Try
 
-                    Dim rk2 As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
+                    Dim rk2 As Microsoft.Win32.RegistryKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
                     ' A SID without Volatile Environment makes http2 Nothing, so the next line
                     ' throws. The outer Catch then moves on to the next SID.
                     Dim http2 As Microsoft.Win32.RegistryKey = rk2.OpenSubKey(cKeys(ii) & "\Volatile Environment")
@@ -260,7 +260,7 @@ Module modScanForUsers
         Dim fKey As String = "Software\Microsoft\Windows NT\CurrentVersion"
         rkKey = Nothing
         Try
-            rkKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, IPAddress).OpenSubKey(fKey, True)
+            rkKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, IPAddress).OpenSubKey(fKey, True)
             If rkKey Is Nothing Then
                 Return False
             Else
@@ -283,7 +283,7 @@ Module modScanForUsers
         Dim retStringx As String = ""
         Dim rkKey As Microsoft.Win32.RegistryKey
         Try
-            rkKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Hive, IPAddress).OpenSubKey(SubKey, False)
+            rkKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Hive, IPAddress).OpenSubKey(SubKey, False)
             If rkKey IsNot Nothing Then
                 retStringx = rkKey.GetValue(Value, "")
                 rkKey.Close()

@@ -106,7 +106,7 @@ Module modScanNameCheck
         Dim fKey As String = "Software\Microsoft\Windows NT\CurrentVersion"
         rkKey = Nothing
         Try
-            rkKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, IPAddress).OpenSubKey(fKey, True)
+            rkKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, IPAddress).OpenSubKey(fKey, True)
             If rkKey Is Nothing Then
                 Return False
             Else
@@ -130,7 +130,7 @@ Module modScanNameCheck
         Dim retStringx As String = ""
         Dim rkKey As Microsoft.Win32.RegistryKey
         Try
-            rkKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Hive, IPAddress).OpenSubKey(SubKey, False)
+            rkKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Hive, IPAddress).OpenSubKey(SubKey, False)
             If rkKey IsNot Nothing Then
                 retStringx = rkKey.GetValue(Value, "")
                 rkKey.Close()

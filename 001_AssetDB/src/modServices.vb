@@ -13,7 +13,7 @@ Module modServices
     Public Sub ListServices(ByVal Computer As String, ByVal LV As ListView)
         Dim lvw As ListViewItem
         Dim Row, Col As Integer
-        Dim sc() As System.ServiceProcess.ServiceController
+        Dim sc() As System.ServiceProcess.RemoteServiceController
         Dim DllErrNum As Integer
 
         Try
@@ -30,7 +30,7 @@ Module modServices
             Call ReportProgress("Connecting to service manager", Color.Black)
 
             Try
-                sc = System.ServiceProcess.ServiceController.GetServices(Computer)
+                sc = System.ServiceProcess.RemoteServiceController.GetServices(Computer)
             Catch srvEx As Exception
                 ' Err.LastDllError is read here because the exception itself is not inspected.
                 ' 1722 gets its own message.
@@ -173,11 +173,11 @@ Module modServices
     '' You can use Service.ServiceName or Service.DisplayName for the Service string
     Public Sub subStartService(ByVal Computer As String, ByVal Service As String)
         On Error GoTo PROC_ERR
-        Dim s As System.ServiceProcess.ServiceController
+        Dim s As System.ServiceProcess.RemoteServiceController
         ' ServiceWhat is set before the control is sent, so the timer polls for this target.
         ServiceWhat = "Running"
         Call ReportProgress("Connecting to service manager", Color.Black)
-        s = New System.ServiceProcess.ServiceController(Service, Computer)
+        s = New System.ServiceProcess.RemoteServiceController(Service, Computer)
         Call ReportProgress("Sending service start control", Color.Black)
         s.Start()
         Formx.tmrServiceTimer.Enabled = True
@@ -196,10 +196,10 @@ PROC_ERR:
     ''' </summary>
     Public Sub PauseService(ByVal Computer As String, ByVal Service As String)
         On Error Resume Next
-        Dim s As System.ServiceProcess.ServiceController
+        Dim s As System.ServiceProcess.RemoteServiceController
         ServiceWhat = "Paused"
         Call ReportProgress("Connecting to service manager", Color.Black)
-        s = New System.ServiceProcess.ServiceController(Service, Computer)
+        s = New System.ServiceProcess.RemoteServiceController(Service, Computer)
         Call ReportProgress("Sending service start control", Color.Black)
         s.Pause()
         Formx.tmrServiceTimer.Enabled = True
@@ -209,10 +209,10 @@ PROC_ERR:
 
     Public Sub ResumeService(ByVal Computer As String, ByVal Service As String)
         On Error Resume Next
-        Dim s As System.ServiceProcess.ServiceController
+        Dim s As System.ServiceProcess.RemoteServiceController
         ServiceWhat = "Running"
         Call ReportProgress("Connecting to service manager", Color.Black)
-        s = New System.ServiceProcess.ServiceController(Service, Computer)
+        s = New System.ServiceProcess.RemoteServiceController(Service, Computer)
         Call ReportProgress("Sending service start control", Color.Black)
         s.Continue()
         Formx.tmrServiceTimer.Enabled = True
@@ -302,13 +302,13 @@ PROC_ERR:
     ''' </summary>
     Public Sub StopService(ByVal Computer As String, ByVal Service As String)
         On Error Resume Next
-        Dim objService As System.ServiceProcess.ServiceController
-        Dim dependsOn() As System.ServiceProcess.ServiceController
+        Dim objService As System.ServiceProcess.RemoteServiceController
+        Dim dependsOn() As System.ServiceProcess.RemoteServiceController
         Dim strError As Boolean
         Dim strList As String
         ServiceWhat = "Stopped"
         Call ReportProgress("Connecting to service manager", Color.Black)
-        objService = New System.ServiceProcess.ServiceController(Service, Computer)
+        objService = New System.ServiceProcess.RemoteServiceController(Service, Computer)
 
         dependsOn = objService.DependentServices
 
@@ -321,7 +321,7 @@ PROC_ERR:
             For i As Integer = 0 To UBound(dependsOn)
                 ' A new controller is created for each dependent so that its Status is read now
                 ' rather than taken from the DependentServices enumeration.
-                Dim objDependent As System.ServiceProcess.ServiceController = New System.ServiceProcess.ServiceController(dependsOn(i).ServiceName, Computer)
+                Dim objDependent As System.ServiceProcess.RemoteServiceController = New System.ServiceProcess.RemoteServiceController(dependsOn(i).ServiceName, Computer)
                 'Check if the dependent service is stopped already
                 If objDependent.Status <> ServiceProcess.ServiceControllerStatus.Stopped Then
                     'The dependent service is not stopped
@@ -355,8 +355,8 @@ PROC_ERR:
     ''' </summary>
     Public Sub UpdateServiceStatus(ByVal Computer As String, ByVal Service As String, ByVal Item As ListViewItem)
         On Error Resume Next
-        Dim s As System.ServiceProcess.ServiceController
-        s = New System.ServiceProcess.ServiceController(Service, Computer)
+        Dim s As System.ServiceProcess.RemoteServiceController
+        s = New System.ServiceProcess.RemoteServiceController(Service, Computer)
         Select Case s.Status
             Case ServiceProcess.ServiceControllerStatus.ContinuePending
                 Item.SubItems(2).Text = "Continue Pending"

@@ -23,7 +23,7 @@ Module modSetSQL
         Dim p As Ping = New Ping()
         Dim r As PingReply = Nothing
 
-        Dim WinServ As ServiceController = Nothing
+        Dim WinServ As RemoteServiceController = Nothing
         Try
             ' Waits up to 2000 ms; only hosts that answer get the registry write.
             r = p.Send(Computer, 2000)
@@ -31,7 +31,7 @@ Module modSetSQL
                 modRegistry.SaveString(Computer, RegistryHive.LocalMachine, "system\currentcontrolset\services\assetdb service\parameters", _
                     "ConnectString", modPublicVariables.ConnectString)
 
-                WinServ = New System.ServiceProcess.ServiceController("CSAssetDBScanner", Computer)
+                WinServ = New System.ServiceProcess.RemoteServiceController("CSAssetDBScanner", Computer)
 
                 ' A stopped service is left stopped.
                 If WinServ.Status = ServiceControllerStatus.Running Then

@@ -43,7 +43,7 @@ Module modSetScanNow
     Public Function ScanNow(ByVal Computer As String) As Boolean
         Dim mPingSender As New Ping()
         Dim mPingReply As PingReply = Nothing
-        Dim mServiceController As ServiceController = Nothing
+        Dim mServiceController As RemoteServiceController = Nothing
 
         Try
             mPingReply = mPingSender.Send(Computer, 2000)
@@ -51,7 +51,7 @@ Module modSetScanNow
                 ' The ScanNow flag is written even when the scanner is already running. The
                 ' service is started only when it is not Running.
                 Call SaveString(Computer, RegistryHive.LocalMachine, "system\currentcontrolset\services\assetdb service\parameters", "ScanNow", "1")
-                mServiceController = New ServiceController("CSAssetDBScanner", Computer)
+                mServiceController = New RemoteServiceController("CSAssetDBScanner", Computer)
                 If mServiceController.Status <> ServiceControllerStatus.Running Then
                     mServiceController.Start()
                 End If

@@ -42,7 +42,7 @@ Module modGetLoggedOnUser
 
 
             ' HKEY_USERS holds one key per loaded profile.
-            hkcu = RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, Computer)
+            hkcu = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.Users, Computer)
             Dim Root As RegistryKey = hkcu.OpenSubKey("")
             sSubKey = Root.GetSubKeyNames
 
@@ -62,7 +62,7 @@ Module modGetLoggedOnUser
 
                                 ' This throws when the profile has no Volatile Environment, and
                                 ' the Catch below then moves on to the next profile.
-                                subKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.Users, Computer).OpenSubKey(sSubKey(i) & "\Volatile Environment").GetSubKeyNames()
+                                subKey = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.Users, Computer).OpenSubKey(sSubKey(i) & "\Volatile Environment").GetSubKeyNames()
                                 'Look in the winlogon registry - wont always be there after some logon
 
                                 'Use this to try and find 'Out of the box' logged on user

@@ -15,9 +15,9 @@ Module modRegistry
 
             Dim RegKey As RegistryKey
             If UseIPAddress Then
-                RegKey = RegistryKey.OpenRemoteBaseKey(Hive, IPAddress).OpenSubKey(SubKey, False)
+                RegKey = RemoteRegistryKey.OpenRemoteBaseKey(Hive, IPAddress).OpenSubKey(SubKey, False)
             Else
-                RegKey = RegistryKey.OpenRemoteBaseKey(Hive, Computer).OpenSubKey(SubKey, False)
+                RegKey = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer).OpenSubKey(SubKey, False)
             End If
 
             If Not RegKey Is Nothing Then
@@ -45,7 +45,7 @@ Module modRegistry
         Dim rk As RegistryKey
         Try
 
-            rk = RegistryKey.OpenRemoteBaseKey(Hive, Computer).CreateSubKey(Subkey, RegistryKeyPermissionCheck.ReadWriteSubTree)
+            rk = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer).CreateSubKey(Subkey, RegistryKeyPermissionCheck.ReadWriteSubTree)
             rk.SetValue(KeyName, Value)
 
             Return ""

@@ -55,10 +55,10 @@ Module modUninstallService
     ''' swallowed, and the return value is never set, so the result is always False.
     ''' </summary>
     Private Function StopService(ByVal Computer As String, ByVal IPAddress As String, ByVal ServiceName As String) As Boolean
-        Dim sc As New ServiceController
+        Dim sc As New RemoteServiceController
         Try
             ' The IP address, not Computer, names the target machine.
-            sc = New ServiceController(ServiceName, IPAddress)
+            sc = New RemoteServiceController(ServiceName, IPAddress)
             If Not sc.Status = ServiceControllerStatus.Stopped Then
                 sc.Stop()
             End If
@@ -125,12 +125,12 @@ Module modUninstallService
 
         Try
 
-            Dim servicesToList As ServiceController()
-            Dim service As ServiceController
+            Dim servicesToList As RemoteServiceController()
+            Dim service As RemoteServiceController
 
             Try
 
-                servicesToList = ServiceController.GetServices(IPAddress)
+                servicesToList = RemoteServiceController.GetServices(IPAddress)
 
 
                 For Each service In servicesToList

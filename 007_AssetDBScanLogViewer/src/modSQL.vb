@@ -89,7 +89,7 @@ TryConnect:
     GetString = ""
 
     Try
-      Dim BaseKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Hive, Computer)
+      Dim BaseKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer)
 
       Dim theSubKey As Microsoft.Win32.RegistryKey = BaseKey.OpenSubKey(SubKey, False)
 

@@ -229,7 +229,7 @@ ErrorHandler:
     Private Function GetString(ByVal Computer As String, ByVal Hive As Microsoft.Win32.RegistryHive, ByVal SubKey As String, ByVal Value As String) As String
         Try
             ' An empty computer name opens the local machine's registry.
-            Dim RegKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(Hive, Computer)
+            Dim RegKey As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer)
             RegKey = RegKey.OpenSubKey(SubKey, False)
             If (Not (RegKey Is Nothing)) Then
                 ' A missing value gives an empty string.

@@ -33,30 +33,30 @@ Public Class AssetDBRemoteInstaller
                     Dim SQLServer As String = ""
                     ' The per-user registry value wins. The machine-wide key is read only when the
                     ' user value is empty.
-                    SQLServer = CStr(GetString("", RegistryHive.CurrentUser, "Software\Telvarix\AssetDB", "DBServer"))
+                    SQLServer = CStr(GetString("", RegistryHive.CurrentUser, "Software\Compulsion\AssetDB", "DBServer"))
                     If SQLServer.Length = 0 Then
-                        SQLServer = CStr(GetString("", RegistryHive.LocalMachine, "Software\Telvarix\AssetDB", "DBServer"))
+                        SQLServer = CStr(GetString("", RegistryHive.LocalMachine, "Software\Compulsion\AssetDB", "DBServer"))
                     End If
                     If SQLServer.Length = 0 Then
-                        SQLServer = CStr(GetString("", RegistryHive.LocalMachine, "Software\Telvarix\AssetDB", "DBServer"))
+                        SQLServer = CStr(GetString("", RegistryHive.LocalMachine, "Software\Compulsion\AssetDB", "DBServer"))
                     End If
                     System.Diagnostics.EventLog.WriteEntry("AssetDB.Remote.Installer - Installation", "SQL Server = " & SQLServer, EventLogEntryType.Information)
                     Dim ConnectStringType As String
-                    ConnectStringType = CStr(GetString("", RegistryHive.CurrentUser, "Software\Telvarix\AssetDB", "ConnectStringType"))
+                    ConnectStringType = CStr(GetString("", RegistryHive.CurrentUser, "Software\Compulsion\AssetDB", "ConnectStringType"))
                     If ConnectStringType.Length = 0 Then
-                        ConnectStringType = CStr(GetString("", RegistryHive.LocalMachine, "Software\Telvarix\AssetDB", "ConnectStringType"))
+                        ConnectStringType = CStr(GetString("", RegistryHive.LocalMachine, "Software\Compulsion\AssetDB", "ConnectStringType"))
                     End If
                     Dim NewConnectString As String
                     ' Any ConnectStringType other than exactly "SQL Authenication", including an
                     ' empty value, uses integrated Windows security.
                     If ConnectStringType <> "SQL Authenication" Then
-                        NewConnectString = "Data Source=" & SQLServer & ";Initial Catalog=TelvarixAsset;Trusted_Connection=yes;Application Name=AssetDB-RemoteInstaller"
+                        NewConnectString = "Data Source=" & SQLServer & ";Initial Catalog=CompulsionAsset;Trusted_Connection=yes;Application Name=AssetDB-RemoteInstaller"
                     Else
                         Dim SQLUserName As String
                         Dim SQLPassword As String
-                        SQLUserName = CStr(GetString("", RegistryHive.CurrentUser, "Software\Telvarix\AssetDB", "SQLUserName"))
-                        SQLPassword = CStr(GetString("", RegistryHive.CurrentUser, "Software\Telvarix\AssetDB", "SQLPassword"))
-                        NewConnectString = "Data Source=" & SQLServer & ";Initial Catalog=TelvarixAsset;User Id=" & SQLUserName & ";Password=" & SQLPassword & ";"
+                        SQLUserName = CStr(GetString("", RegistryHive.CurrentUser, "Software\Compulsion\AssetDB", "SQLUserName"))
+                        SQLPassword = CStr(GetString("", RegistryHive.CurrentUser, "Software\Compulsion\AssetDB", "SQLPassword"))
+                        NewConnectString = "Data Source=" & SQLServer & ";Initial Catalog=CompulsionAsset;User Id=" & SQLUserName & ";Password=" & SQLPassword & ";"
                     End If
                     Connectstring = NewConnectString
                 End If

@@ -9,7 +9,7 @@ Module modRegistry
     ''' </summary>
     Public Function GetString(ByVal Computer As String, ByVal Hive As Microsoft.Win32.RegistryHive, ByVal SubKey As String, ByVal Value As String)
         Try
-            Dim ThisKey As RegistryKey = RegistryKey.OpenRemoteBaseKey(Hive, Computer)
+            Dim ThisKey As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer)
             ThisKey = ThisKey.OpenSubKey(SubKey, False)
             If Not ThisKey Is Nothing Then
                 GetString = ThisKey.GetValue(Value, "")

@@ -17,7 +17,7 @@ Module modRegistry
 
             Dim Result, Registry As Microsoft.Win32.RegistryKey
 
-            Registry = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Hive, Computer)
+            Registry = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer)
 
             Result = Registry.OpenSubKey(SubKey, False)
 
@@ -71,7 +71,7 @@ Module modRegistry
     Public Sub SaveString(ByVal Computer As String, ByVal Hive As RegistryHive, ByVal Subkey As String, ByVal KeyName As String, ByVal Value As String)
 
         Try
-            Dim regkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Hive, Computer)
+            Dim regkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer)
             regkey = regkey.CreateSubKey(Subkey, Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
             regkey.SetValue(KeyName, Value)
         Catch ex As Exception
@@ -83,7 +83,7 @@ Module modRegistry
     Public Sub SaveDWord(ByVal Computer As String, ByVal Hive As RegistryHive, ByVal Subkey As String, ByVal KeyName As String, ByVal Value As String)
 
         Try
-            Dim regkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Hive, Computer)
+            Dim regkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer)
             regkey = regkey.CreateSubKey(Subkey, Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
             ' The string is converted to a 32-bit number. Text that cannot convert raises an
             ' error, which is logged.
@@ -107,7 +107,7 @@ Module modRegistry
 
         Try
 
-            regKey = RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Computer).OpenSubKey(sKeyName, True)
+            regKey = RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Computer).OpenSubKey(sKeyName, True)
             If regKey Is Nothing Then
                 Return False
             Else

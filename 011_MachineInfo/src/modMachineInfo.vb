@@ -450,7 +450,7 @@ Module modMachineInfo
 
         Try
             xRegistry = _
-                Microsoft.Win32.RegistryKey.OpenRemoteBaseKey _
+                Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey _
                  (Microsoft.Win32.RegistryHive.LocalMachine, Computer).OpenSubKey _
                              ("Software\Microsoft\Windows NT\CurrentVersion\Winlogon")
 
@@ -491,7 +491,7 @@ Module modMachineInfo
 
         Try
             Dim regkeys As String()
-            regkeys = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey _
+            regkeys = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey _
                             (Microsoft.Win32.RegistryHive.Users, Scan.IPAddress).OpenSubKey("").GetSubKeyNames
 
             For xHive As Integer = 0 To regkeys.Length - 1
@@ -504,7 +504,7 @@ Module modMachineInfo
                 Dim subkeyName As String()
                 Try
                     subkeyName = _
-                        Microsoft.Win32.RegistryKey.OpenRemoteBaseKey _
+                        Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey _
                              (Microsoft.Win32.RegistryHive.Users, Scan.IPAddress).OpenSubKey(regkeys(xHive) & "\Volatile Environment").GetSubKeyNames
                     Dim xDomain As String
                     Dim xUser As String
@@ -1440,7 +1440,7 @@ Module modMachineInfo
     Private Sub MachineInfoServices(ByVal Scan As ScanDetails)
         Dim sDisplayName As String = ""
         Dim qsc As QUERY_SERVICE_CONFIG
-        Dim xServices() As ServiceController
+        Dim xServices() As RemoteServiceController
         Dim sStartType As String = ""
         Dim sAccount As String = ""
 
@@ -1479,7 +1479,7 @@ Module modMachineInfo
             '       WMI failed - read the services using the service control manager
             '
             ServiceList.Length = 0
-            xServices = ServiceController.GetServices(Scan.Computer)
+            xServices = RemoteServiceController.GetServices(Scan.Computer)
             For iService As Integer = 0 To UBound(xServices)
                 sDisplayName = ""
                 sStartType = ""
@@ -1811,7 +1811,7 @@ Module modMachineInfo
                 End If
             End If
         End If
-        Dim s As ServiceController = Nothing
+        Dim s As RemoteServiceController = Nothing
         Dim bRemote As Boolean = False
 
         Try
@@ -1830,7 +1830,7 @@ Module modMachineInfo
                 SaveString(Scan.Computer, RegistryHive.LocalMachine, "SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters", "ConnectString", ConnectString, Scan)
 
                 Try
-                    s = New ServiceController(sdescription, Scan.Computer)
+                    s = New RemoteServiceController(sdescription, Scan.Computer)
                     Debug.Print(s.ServiceHandle.IsInvalid)
                     If DebugMI = True Then DebugOut(Scan.Computer, "Remote scanning service is installed")
                     'if the service is already installed then we start it (if its stopped)
@@ -2494,7 +2494,7 @@ L0:
             Exit Function
         End If
         Try
-            thekey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey _
+            thekey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey _
                 (Hive, Computer).CreateSubKey(Subkey, RegistryKeyPermissionCheck.ReadWriteSubTree)
             thekey.SetValue(KeyName, Value)
         Catch
@@ -2518,7 +2518,7 @@ L0:
         '
         Try
 
-            RegKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey _
+            RegKey = Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey _
                                  (Hive, IPAddress).OpenSubKey _
                                         (SubKey, False)
             '
@@ -2602,7 +2602,7 @@ L0:
         Dim objRemoteReg As RegistryKey = Nothing
         Try
             objRemoteReg = _
-                Microsoft.Win32.RegistryKey.OpenRemoteBaseKey _
+                Microsoft.Win32.RemoteRegistryKey.OpenRemoteBaseKey _
                     (Microsoft.Win32.RegistryHive.LocalMachine, _
                         IPAddress).OpenSubKey(xReg, True)
             If objRemoteReg Is Nothing Then

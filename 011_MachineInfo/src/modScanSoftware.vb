@@ -285,14 +285,14 @@ Module modScanSoftware
 
 
         Try
-            ArrayDir = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData").GetSubKeyNames()
+            ArrayDir = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData").GetSubKeyNames()
             For cnt = LBound(ArrayDir) To UBound(ArrayDir)
 
                 Application.DoEvents()
 
                 If CStr(ArrayDir(cnt)).Length < 10 Then
 
-                    SubArr = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData\" + CStr(ArrayDir(cnt)) + "\Products").GetSubKeyNames()
+                    SubArr = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData\" + CStr(ArrayDir(cnt)) + "\Products").GetSubKeyNames()
                     GroupCount = (minpercent - MaxPercent) / UBound(SubArr)
 
                     For cnt3 = LBound(SubArr) To UBound(SubArr)
@@ -550,7 +550,7 @@ Module modScanSoftware
         If Scan.RegistryAccess Then
             ''start gathering MSI files
 
-            ArrayDir = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Uninstall").GetSubKeyNames()
+            ArrayDir = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Uninstall").GetSubKeyNames()
 
             GroupCount = (minpercent - MaxPercent) / UBound(ArrayDir)
             For cnt = LBound(ArrayDir) To UBound(ArrayDir)
@@ -596,7 +596,7 @@ Module modScanSoftware
             MaxPercent = 90
             minpercent = 95
             'altenative way of getting products installed by the new MSI's 
-            ArrayDir = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData").GetSubKeyNames()
+            ArrayDir = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData").GetSubKeyNames()
 
 
             For cnt = LBound(ArrayDir) To UBound(ArrayDir)
@@ -605,7 +605,7 @@ Module modScanSoftware
 
                 If CStr(ArrayDir(cnt)).Length < 10 Then
 
-                    SubArr = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData\" + CStr(ArrayDir(cnt)) + "\Products").GetSubKeyNames()
+                    SubArr = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData\" + CStr(ArrayDir(cnt)) + "\Products").GetSubKeyNames()
 
                     GroupCount = (minpercent - MaxPercent) / UBound(SubArr)
 
@@ -836,7 +836,7 @@ NextName2:
         Dim RKey As RegistryKey
         Dim Soft As SoftwareEntryType
 
-        RKey = RegistryKey.OpenRemoteBaseKey(Hive, Computer).OpenSubKey(BaseKey, False)
+        RKey = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer).OpenSubKey(BaseKey, False)
         Soft.Name = CStr(RKey.GetValue("DisplayName", ""))
         Soft.Version = CStr(RKey.GetValue("DisplayVersion", ""))
         Soft.Location = CStr(RKey.GetValue("InstallLocation", ""))

@@ -89,7 +89,7 @@ namespace AssetDBDLL
 			string value = "";
 			try
 			{
-				key = RegistryKey.OpenRemoteBaseKey(hive, "").OpenSubKey(subKeyPath, false);
+				key = RemoteRegistryKey.OpenRemoteBaseKey(hive, "").OpenSubKey(subKeyPath, false);
 				if (key != null)
 				{
 					value = Conversions.ToString(key.GetValue(valueName, ""));
