@@ -86,7 +86,7 @@ Public Class AssetDBRemoteInstaller
                 Me.Close()
             End If
         Catch ex As Exception
-
+            FullComplete = True
         Finally
             ' This runs after success, after a caught error, and after a wrong argument count. The
             ' timer checks every second and closes the form only once FullComplete is set.
