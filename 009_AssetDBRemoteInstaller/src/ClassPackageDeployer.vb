@@ -55,8 +55,8 @@ Public Class ClassPackageDeployer
             CheckComputerName(Computer, IPAddress)
             If xPackage.Methods Is Nothing Then Throw New Exception("Package has no steps")
 
-            For Each Step1 As Method In xPackage.Methods.OrderBy(Function(M) M.StepOrder)
-                If RunMethod(Step1) = False Then Exit Sub
+            For Each ThisStep As Method In xPackage.Methods.OrderBy(Function(M) M.StepOrder)
+                If RunMethod(ThisStep) = False Then Exit Sub
             Next
             RaiseEvent Progress(Computer, "Package installed successfully", Color.LightGreen)
         Catch ex As Exception
