@@ -77,7 +77,7 @@ Public Class frmCreateAssetDB
                 ConnectString = ServerConnectString("CompulsionAsset")
                 Dim Batch As New System.Text.StringBuilder
                 Dim Count As Integer = 0
-                For Each Line As String In IO.File.ReadAllLines(Application.StartupPath & "\AssetDB.sql").Concat({"GO"})
+                For Each Line As String In IO.File.ReadAllLines(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(frmCreateAssetDB).Assembly.Location), "AssetDB.sql")).Concat({"GO"})
                     If Line.Trim.ToUpper <> "GO" Then
                         Batch.AppendLine(Line)
                     ElseIf Batch.ToString.Trim.Length > 0 Then

@@ -1,3 +1,4 @@
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("AssetDB.Tests")>
 Module modGetBestLocalIPAddress
 
     ''' <summary>

@@ -1409,7 +1409,8 @@ DeletePrinterError:
 
     Public Function SaveMemory() As Integer
         ' Passing -1 for both sizes asks Windows to trim the working set. Pages come back as they
-        ' are touched. A nonzero result means success.
+        ' are touched. A nonzero result means success; where the call is missing (Mono) it is 0.
+        On Error Resume Next
         Return SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess.Handle, -1, -1)
     End Function
 
