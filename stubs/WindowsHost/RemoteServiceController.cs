@@ -4,6 +4,7 @@
 using System;
 using System.ComponentModel;
 using System.Linq;
+using System.Reflection;
 using System.Runtime.InteropServices;
 using Microsoft.Win32.SafeHandles;
 using WindowsHost;
@@ -76,9 +77,11 @@ namespace System.ServiceProcess
             return Enum.TryParse((s["State"] ?? "Stopped").Replace(" ", ""), true, out st) ? st : ServiceControllerStatus.Stopped;
         }
 
-        // Windows' texts of the service control manager's errors (Mono's own are different).
+        // Windows' texts of the service control manager's errors (Mono's own are different). The code also reads
+        // the error number as Err.LastDllError, which the failed Windows call leaves behind.
         static Win32Exception Error(int code)
         {
+            typeof(Marshal).GetMethod("SetLastWin32Error", BindingFlags.NonPublic | BindingFlags.Static)?.Invoke(null, new object[] { code });
             switch (code)
             {
                 case 1722: return new Win32Exception(code, "The RPC server is unavailable");
