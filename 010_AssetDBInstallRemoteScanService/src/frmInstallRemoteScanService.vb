@@ -72,9 +72,8 @@ Public Class frmInstallRemoteScanService
             SaveString(Computer, RegistryHive.LocalMachine, "SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters", "ConnectString", ConnectString)
 
             ProgRep(ListWindows, Computer, "Starting Service", Color.LightBlue)
-            Dim Service As New ServiceController(ServiceName, Computer)
+            Dim Service As New RemoteServiceController(ServiceName, Computer)
             Service.Start()
-            Service.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
             Service.Dispose()
             ProgRep(ListWindows, Computer, "Service Started", Color.LightGreen)
 

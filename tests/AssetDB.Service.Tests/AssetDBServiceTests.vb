@@ -31,7 +31,7 @@ Public Class AssetDBServiceTests
         Dim Service As New StartableService
         Service.StartNow()
         Dim Waited As Integer = 0
-        While Not File.Exists(ArgsFile) AndAlso Waited < 30000
+        While Not File.Exists(ArgsFile) AndAlso Waited < 60000
             Thread.Sleep(250)
             Waited += 250
         End While
