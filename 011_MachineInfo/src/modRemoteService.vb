@@ -8,7 +8,7 @@ Module modRemoteService
 
     Public Sub StopService(ByVal Computer As String, ByVal ServiceName As String, ByVal WaitForStop As Boolean)
         On Error Resume Next
-        Dim s As New ServiceController(ServiceName, If(Computer = "", ".", Computer))
+        Dim s As New RemoteServiceController(ServiceName, If(Computer = "", ".", Computer))
         If s.Status <> ServiceControllerStatus.Stopped Then s.Stop()
         If WaitForStop = True Then s.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
         s.Dispose()
@@ -16,7 +16,7 @@ Module modRemoteService
 
     Public Sub StartService(ByVal Computer As String, ByVal ServiceName As String, ByVal Args() As String)
         On Error Resume Next
-        Dim s As New ServiceController(ServiceName, If(Computer = "", ".", Computer))
+        Dim s As New RemoteServiceController(ServiceName, If(Computer = "", ".", Computer))
         If s.Status <> ServiceControllerStatus.Running Then
             If Args Is Nothing Then s.Start() Else s.Start(Args)
         End If

@@ -114,6 +114,21 @@ namespace System.ServiceProcess
                 StatusOf(s) != ServiceControllerStatus.Stopped ? 1056 : string.Equals(s["StartMode"], "Disabled", StringComparison.OrdinalIgnoreCase) ? 1058 : 0, "Running");
         }
 
+        public void Start(string[] args)
+        {
+            Start();
+        }
+
+        public void WaitForStatus(ServiceControllerStatus desiredStatus, TimeSpan timeout)
+        {
+            DateTime until = DateTime.Now + timeout;
+            while (Status != desiredStatus)
+            {
+                if (DateTime.Now > until) throw new System.ServiceProcess.TimeoutException("Time out has expired and the operation has not been completed.");
+                Threading.Thread.Sleep(250);
+            }
+        }
+
         public void Stop()
         {
             foreach (RemoteServiceController d in DependentServices)
