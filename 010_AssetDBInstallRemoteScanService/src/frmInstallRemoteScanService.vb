@@ -61,8 +61,8 @@ Public Class frmInstallRemoteScanService
             ProgRep(ListWindows, Computer, "Deleting Service", Color.LightBlue)
             UninstallService(Computer, IPAddress, ServiceName)
 
-            ' The service starts MachineInfo.exe from its own folder, the admin$ share (%SystemRoot%).
-            For Each FileName As String In New String() {"AssetDB.Service.exe", "MachineInfo.exe", "AssetDBDLL.dll"}
+            ' The service starts MachineInfo.exe from its own folder, the admin$ share (%SystemRoot%); the dlls are theirs.
+            For Each FileName As String In New String() {"AssetDB.Service.exe", "MachineInfo.exe", "AssetDBDLL.dll", "WindowsHost.dll"}
                 FileCopy(Application.StartupPath & "\" & FileName, "\\" & Computer & "\admin$\" & FileName)
                 ProgRep(ListWindows, Computer, FileName & " Copied", Color.LightBlue)
             Next
