@@ -181,7 +181,7 @@ Public Class frmComputerReport
                     SB.Append(AddHTMLHeaderItem("User Details"))
                     SB.Append("<font size=""3""><table id=""software"">")
 
-                    SB.Append(AddHTMLTableItem("Login Name", Formx.lblLastLogon.Text, True, False, True, False, False))
+                    SB.Append(AddHTMLTableItem("Login Name", Formx.lblLoginName.Text, True, False, True, False, False))
 
                     SB.Append(AddHTMLTableItem("First Name", Formx.lblFirstName.Text, True, True, True, False, False))
                     SB.Append(AddHTMLTableItem("Last Name", Formx.lblLastName.Text, True, False, True, False, False))
@@ -380,6 +380,7 @@ Public Class frmComputerReport
         EnableButtons(False)
 
         CopyFiles()
+        System.IO.Directory.CreateDirectory(System.Environment.GetEnvironmentVariable("TEMP") & "\JaltaTia")
 
         Me.Cursor = Cursors.WaitCursor
 

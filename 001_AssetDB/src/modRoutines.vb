@@ -710,8 +710,8 @@ DeletePrinterError:
         On Error Resume Next
         EnableFormx(False)
         Application.DoEvents()
-        If Formx.lblIPAddress.ForeColor = Color.Red Then Exit Sub
-        If Formx.txtComputer.Text = "" Then Exit Sub
+        If Formx.lblIPAddress.ForeColor = Color.Red Then EnableFormx(True) : Exit Sub
+        If Formx.txtComputer.Text = "" Then EnableFormx(True) : Exit Sub
         Dim netMac As String
         Dim WMIPath As String
         Dim i As Integer
@@ -1224,10 +1224,10 @@ DeletePrinterError:
         myDataReader.Read()
         msg = myDataReader("DiskComputer")
         msg = Microsoft.VisualBasic.Left(Disk, 1) & ":"
-        ' History is "^"-separated entries of "date,free". A value starting with "^" gives an
-        ' empty first element, which is why the loop starts at 1. "^A,500^B,450" gives rows for A
-        ' and B, where A and B are dates CDate can read.
-        mySplit = Split(myDataReader("History"), "^")
+        ' History is "^"-separated entries of "date,free". The "^" put in front gives an empty
+        ' first element, so entry i from 1 goes to row i + 1. "A,500^B,450" gives rows for A and B,
+        ' where A and B are dates CDate can read.
+        mySplit = Split("^" & myDataReader("History"), "^")
 
         ReportProgress("Generating Disk History - Please Wait", Color.Black)
 

@@ -489,13 +489,12 @@ NextFor:
         SNMPCommunities = GetString("", Microsoft.Win32.RegistryHive.CurrentUser, "Software\Compulsion\AssetDB", "SNMPCommunities", False)
 
         Dim j As Integer
-        ' Tried only when the setting splits into at least two parts: "public" alone gives upper
-        ' bound 0 and no community is tried, while "public;private" tries both in order.
+        ' Each community of the setting is tried in order: "public;private" tries both.
         Dim MyComStrings() As String
 
         MyComStrings = Split(SNMPCommunities, ";")
         Dim ComputerName() As String
-        If UBound(MyComStrings) > 0 Then
+        If UBound(MyComStrings) >= 0 Then
             For j = 0 To UBound(MyComStrings)
                 Scan.Comments = GetSNMPDescription(IPAddress, MyComStrings(j))
                 ' The two failure texts are compared exactly; any other reply, including an empty

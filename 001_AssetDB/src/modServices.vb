@@ -98,10 +98,10 @@ Module modServices
             LV.Columns(5).Width = 0
             LV.Columns(6).Width = 0
 
-            Formx.lvwServices.Sort()
+            LV.Sort()
             ' The column 1 sorter is set only after the list is filled, so adding rows above did
             ' not trigger re-sorting.
-            Formx.lvwServices.ListViewItemSorter = New ListViewSorter(1, SortOrder.Ascending, "String")
+            LV.ListViewItemSorter = New ListViewSorter(1, SortOrder.Ascending, "String")
 
         Catch ex As Exception
         Finally

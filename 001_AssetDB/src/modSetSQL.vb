@@ -31,7 +31,7 @@ Module modSetSQL
                 modRegistry.SaveString(Computer, RegistryHive.LocalMachine, "system\currentcontrolset\services\assetdb service\parameters", _
                     "ConnectString", modPublicVariables.ConnectString)
 
-                WinServ = New System.ServiceProcess.RemoteServiceController("CSAssetDBScanner", Computer)
+                WinServ = New System.ServiceProcess.RemoteServiceController("AssetDB Service", Computer)
 
                 ' A stopped service is left stopped.
                 If WinServ.Status = ServiceControllerStatus.Running Then

@@ -51,7 +51,7 @@ Module modSetScanNow
                 ' The ScanNow flag is written even when the scanner is already running. The
                 ' service is started only when it is not Running.
                 Call SaveString(Computer, RegistryHive.LocalMachine, "system\currentcontrolset\services\assetdb service\parameters", "ScanNow", "1")
-                mServiceController = New RemoteServiceController("CSAssetDBScanner", Computer)
+                mServiceController = New RemoteServiceController("AssetDB Service", Computer)
                 If mServiceController.Status <> ServiceControllerStatus.Running Then
                     mServiceController.Start()
                 End If

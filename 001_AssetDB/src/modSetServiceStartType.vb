@@ -66,8 +66,8 @@ Module modSetServiceStartType
             End Select
         End If
 
-        ' Ready is reported only while the status strip is still black, so a red error message
+        ' Ready is reported only while the status text is still black, so a red error message
         ' stays visible.
-        If Formx.StatusStrip1.ForeColor = System.Drawing.Color.Black Then Call ReportProgress("Ready", Color.Green)
+        If Formx.ToolStripStatusLabel1.ForeColor = System.Drawing.Color.Black Then Call ReportProgress("Ready", Color.Green)
     End Function
 End Module
