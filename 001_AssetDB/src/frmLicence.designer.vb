@@ -656,7 +656,7 @@ Partial Class frmLicence
         Me.TableLayoutPanel4.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle)
         Me.TableLayoutPanel4.Controls.Add(Me.Label6, 0, 2)
         Me.TableLayoutPanel4.Controls.Add(Me.lvwComputers, 0, 1)
-        Me.TableLayoutPanel4.Controls.Add(Me.lblComputerCount, 0, 2)
+        Me.TableLayoutPanel4.Controls.Add(Me.lblComputerCount, 0, 3)
         Me.TableLayoutPanel4.Controls.Add(Me.Label5, 0, 0)
         Me.TableLayoutPanel4.Controls.Add(Me.lblPackage, 1, 0)
         Me.TableLayoutPanel4.Controls.Add(Me.Label7, 2, 0)
