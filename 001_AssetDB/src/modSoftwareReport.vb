@@ -451,7 +451,7 @@ NextOne:        Next
                                                 BMatch = False
                                             End If
                                         Next
-                                        If BMatch = False Then GoTo NextLine
+                                        If BMatch = True Then GoTo NextLine
                                     End If
 
                                     'see if software already added
