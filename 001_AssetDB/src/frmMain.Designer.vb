@@ -276,6 +276,7 @@ Partial Class frmMain
         For i As Integer = 0 To UBound(Pairs) Step 2
             Table.Controls.Add(New Label With {.Text = CStr(Pairs(i)), .AutoSize = True, .Font = New Font(Me.Font, FontStyle.Bold)})
             CType(Pairs(i + 1), Label).AutoSize = True
+            CType(Pairs(i + 1), Label).MinimumSize = New Size(170, 0)
             Table.Controls.Add(CType(Pairs(i + 1), Label))
         Next
         Return Table

@@ -841,7 +841,7 @@ DeletePrinterError:
             ' Printers are stored as "¬"-separated pairs of name and second column. "P1¬D1¬P2¬D2"
             ' gives rows (P1, D1) and (P2, D2). An odd count raises an error on the last pair,
             ' which is caught, and the rows added so far are kept.
-            PString = Split(myDataReader.Item("Printers"), "¬")
+            PString = Split(myDataReader.Item("Printers") & "", "¬")
             SQLSelect = OldSelect
             Try
                 For i = 0 To UBound(PString) Step 2
