@@ -1,0 +1,185 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports Microsoft.Win32
+Imports Xunit
+
+' The main window against the SQL Server stand-in (127.0.0.1, sa), with the settings the database wizard records.
+' Its rows are computers named MAINWIN-*.
+<Collection("AssetDB database")>
+Public Class MainWindowTests
+    Implements IDisposable
+
+    Private ReadOnly Window As frmMain
+
+    Public Sub New()
+        Dim Key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB")
+        Key.SetValue("DBServer", "127.0.0.1")
+        Key.SetValue("ConnectStringType", "SQL Authenication")
+        Key.SetValue("SQLUserName", "sa")
+        Key.SetValue("SQLPassword", "AssetDB1!")
+        GetConnectionString()
+        For Each Table As String In {"Asset where Computer", "DriveHistory where DriveComputer", "Software where SoftComputer"}
+            SingleCommand("Delete from " & Table & " like 'MAINWIN-%'")
+        Next
+        SingleCommand("Insert into Asset (Computer, [IP Address], LoggedOn, archived) values ('MAINWIN-ALPHA', '10.250.1.1', 'CORP\walpha', 0)")
+        SingleCommand("Insert into Asset (Computer, [IP Address], LoggedOn, archived) values ('MAINWIN-BRAVO', '10.250.2.2', 'CORP\wbravo', 0)")
+        SingleCommand("Insert into Asset (Computer, [IP Address], LoggedOn, archived) values ('MAINWIN-OLD', '10.250.1.9', 'CORP\wold', 1)")
+        Window = New frmMain
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Window.Dispose()
+    End Sub
+
+    Private Function Listed() As String()
+        Return Window.lvwComputers.Items.Cast(Of ListViewItem).Select(Function(Item) Item.Text).Where(Function(Name) Name.StartsWith("MAINWIN-")).ToArray
+    End Function
+
+    ' Opening the window finds the database and lists the computers not archived, with their count.
+    <Fact>
+    Public Sub StartUpListsTheComputersFromTheDatabase()
+        Window.Show()
+
+        Assert.Equal({"MAINWIN-ALPHA", "MAINWIN-BRAVO"}, Listed())
+        Assert.Equal("CORP\wbravo", Window.lvwComputers.FindItemWithText("MAINWIN-BRAVO").SubItems(1).Text)
+        Assert.Equal(Window.lvwComputers.Items.Count & " Node(s)", Window.lblComputerCount.Text)
+        Assert.Same(Window, Formx)
+    End Sub
+
+    ' The filter text begins the computer name, the IP address or the logged-on user, as the option chooses.
+    <Fact>
+    Public Sub FilterOnComputerIPAddressAndUser()
+        Window.Show()
+
+        Window.txtFilter.Text = "MAINWIN-B"
+        Assert.Equal({"MAINWIN-BRAVO"}, Listed())
+        Assert.Equal("1 Node(s)", Window.lblComputerCount.Text)
+
+        Window.optIPAddress.Checked = True
+        Window.txtFilter.Text = "10.250.1."
+        Assert.Equal({"MAINWIN-ALPHA"}, Listed())
+
+        Window.optUser.Checked = True
+        Window.txtFilter.Text = "CORP\wb"
+        Assert.Equal({"MAINWIN-BRAVO"}, Listed())
+    End Sub
+
+    ' Selecting an offline computer shows its Asset row, history, software and disks from the database.
+    <Fact>
+    Public Sub SelectedComputerShowsItsAssetRow()
+        SingleCommand("Update Asset set Manufacturer = 'Contoso', OS = 'Windows 10 Pro', [Physical Memory] = '8192', LoggedOn = '', " &
+                      "History = '2024/01/02~Scanned^2024/02/03~Memory changed^' where Computer = 'MAINWIN-ALPHA'")
+        Window.Show()
+
+        Window.lvwComputers.FindItemWithText("MAINWIN-ALPHA").Selected = True
+
+        Assert.Equal("MAINWIN-ALPHA", Window.txtComputer.Text)
+        Assert.Equal("Contoso", Window.lblManufacturer.Text)
+        Assert.Equal("Windows 10 Pro", Window.lblOperatingSystem.Text)
+        Assert.Equal("8192", Window.lblPhysicalMemory.Text)
+        Assert.Equal("10.250.1.1", Window.lblIPAddress.Text)
+        Assert.Equal(Color.Red, Window.lblIPAddress.ForeColor)
+        Assert.Equal({"2024/01/02", "Memory changed"}, {Window.lvwHistory.Items(0).Text, Window.lvwHistory.Items(1).SubItems(1).Text})
+        Assert.True(Window.MenuStrip1.Enabled)
+    End Sub
+
+    ' The disk list comes from DriveHistory, and choosing a disk draws its history.
+    <Fact>
+    Public Sub DiskAndItsHistoryReachTheGraph()
+        SingleCommand("Insert into DriveHistory (DiskComputer, DriveComputer, [Size], [Free], FileSystem, History) values " &
+                      "('MAINWIN-ALPHA~C', 'MAINWIN-ALPHA', '100000', '40000', 'NTFS', '2024/01/01,60000^2024/02/01,50000^2024/03/01,40000')")
+        SingleCommand("Update Asset set LoggedOn = '' where Computer = 'MAINWIN-ALPHA'")
+        Window.Show()
+        Window.lvwComputers.FindItemWithText("MAINWIN-ALPHA").Selected = True
+        Window.TabControl1.SelectedTab = Window.tabDisks
+
+        Dim Disk As ListViewItem = Window.lvwDisks.Items.Cast(Of ListViewItem).Single
+        Assert.Equal({"C", "100000", "NTFS", "MAINWIN-ALPHA~C"}, {Disk.Text, Disk.SubItems(2).Text, Disk.SubItems(5).Text, CStr(Disk.Tag)})
+        Disk.Selected = True
+
+        Assert.Equal({60000.0, 50000.0, 40000.0}, GraphEntry.Select(Function(Point) Point.Space).ToArray)
+        Assert.Equal(New Date(2024, 2, 1).ToOADate, GraphEntry(1).ConvertedDate)
+        Assert.NotNull(Window.picDrive.Image)
+    End Sub
+
+    ' Records split on "^", fields on "§", six columns.
+    <Fact>
+    Public Sub SplitSoftwareFillsSixColumns()
+        Dim LV As New ListView
+        SplitSoftware(LV, "Viewer§3.4§C:\Viewer§§Fabrikam§bob^Editor§1.2§C:\Editor§KEY-1§Contoso§alice^")
+
+        Assert.Equal({"Editor", "1.2", "C:\Editor", "KEY-1", "Contoso", "alice"}, LV.Items.Cast(Of ListViewItem).Single(Function(Item) Item.Text = "Editor").SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(S) S.Text).ToArray)
+        Assert.Equal(2, LV.Items.Count)
+    End Sub
+
+    ' A command saved in the command editor reaches the Tools menu item of the same number.
+    <Fact>
+    Public Sub ToolCommandIsReadBackAsSaved()
+        Dim Editor As New frmEditCommands
+        Editor.Show()
+        Editor.lvwCommands.Items(10).Selected = True
+        Editor.txtCaption.Text = "List"
+        Editor.txtDirectory.Text = "/bin"
+        Editor.txtProgram.Text = "ls"
+        Editor.txtParameters.Text = "-l"
+        Editor.CheckBox1.Checked = True
+        Editor.Button1.PerformClick()
+        Editor.Close()
+
+        GetToolCommands()
+
+        Assert.Equal("/bin\ls -l", Window.Tool11ToolStripMenuItem.Tag)
+        Assert.Equal({"List", "List"}, {Window.Tool11ToolStripMenuItem.Text, Window.CMTool11.Text})
+        Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB").SetValue("Tool10Enabled", "0")
+    End Sub
+
+    ' Six 0xFF bytes and the MAC sixteen times, sent to the subnet's broadcast address on port 6300.
+    <Fact>
+    Public Sub MagicPacketGoesToTheBroadcastAddress()
+        Using Listener As New UdpClient(New IPEndPoint(IPAddress.Parse("127.0.0.255"), 6300))
+            MagicPacket("00:11:22:AA:BB:CC", "127.0.0.1", "255.255.255.0")
+            Dim Sender As IPEndPoint = Nothing
+            Dim Packet() As Byte = Listener.Receive(Sender)
+
+            Assert.Equal(New Byte() {255, 255, 255, 255, 255, 255}, Packet.Take(6).ToArray)
+            For Repeat As Integer = 0 To 15
+                Assert.Equal(New Byte() {&H0, &H11, &H22, &HAA, &HBB, &HCC}, Packet.Skip(6 + Repeat * 6).Take(6).ToArray)
+            Next
+        End Using
+    End Sub
+
+    ' "hwnd,computer,ConnectString,-u|,number", as MachineInfo splits it on commas.
+    <Fact>
+    Public Sub MachineInfoCommandLine()
+        Dim Parts() As String = Split(Window.MachineInfoCommandLine("MAINWIN-ALPHA", True, 3), ",")
+
+        Assert.Equal({Window.txtScanProgress.Handle.ToInt32.ToString, "MAINWIN-ALPHA", ConnectString, "-u", "3"}, Parts)
+        Assert.Equal("", Split(Window.MachineInfoCommandLine("MAINWIN-ALPHA", False, 0), ",")(3))
+    End Sub
+
+    ' A scan waits while MaxScanCount scans run, and Stop Scanning ends the wait without starting it.
+    <Fact>
+    Public Sub ScanWaitsForAFreeSlotUntilStopped()
+        Window.Show()
+        MaxScanCount = 1
+        Window.ScanProcesses.Add(Process.Start("sleep", "1"))
+        Dim Started As Date = Now
+
+        Window.ScanComputers(New List(Of String) From {"MAINWIN-ALPHA"}, False)
+
+        Assert.True((Now - Started).TotalMilliseconds > 800)
+        Assert.Equal("MAINWIN-ALPHA", Window.Scans(0).ProgressBar.Computer)
+
+        Dim Running As Process = Process.Start("sleep", "30")
+        Window.ScanProcesses.Add(Running)
+        Dim StopTimer As New Timer With {.Interval = 300, .Enabled = True}
+        AddHandler StopTimer.Tick, Sub() Window.mnuStopScan.PerformClick()
+        Window.ScanComputers(New List(Of String) From {"MAINWIN-BRAVO"}, False)
+        StopTimer.Dispose()
+
+        Assert.True(StopScan)
+        Assert.Equal(1, Window.Scans.Count)
+        Assert.True(Running.WaitForExit(2000))
+    End Sub
+
+End Class
