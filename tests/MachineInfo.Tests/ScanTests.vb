@@ -69,13 +69,13 @@ Public Class ScanTests
     ' With no valid licence key ScanComputer stops at the gate and writes nothing.
     <Fact>
     Public Sub ScanComputerWithoutLicenceWritesNoAsset()
-        Exec("Delete from Asset where PreDomainName='MIHOST1'")
+        Exec("Delete from Asset where PreDomainName='MIGATE'")
         modPublic.MainComplete = False
 
-        modMachineInfo.ScanComputer("mihost1", False)
+        modMachineInfo.ScanComputer("migate", False)
 
         Assert.True(modPublic.MainComplete)
-        Assert.Equal("0", Field("Select count(*) from Asset where PreDomainName='MIHOST1'"))
+        Assert.Equal("0", Field("Select count(*) from Asset where PreDomainName='MIGATE'"))
     End Sub
 
     ' A new day's free space is appended to the drive's history, after the days already there.
