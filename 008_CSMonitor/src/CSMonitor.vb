@@ -196,7 +196,7 @@ ErrorHandler:
     End Sub
 
     Private Function IsComputerNameArgument(ByVal Computer As String) As Boolean
-        If Computer Is Nothing Then Return False
+        If String.IsNullOrEmpty(Computer) Then Return False
         For Each c As Char In Computer
             If c = ","c OrElse c = """"c OrElse Char.IsWhiteSpace(c) OrElse Char.IsControl(c) Then
                 Return False
