@@ -22,10 +22,13 @@ Public Class frmCreateAssetDB
         Return "Data Source=" & cmbServer.Text & ";Initial Catalog=" & Database & ";Trusted_Connection=yes;Application Name=AssetDB"
     End Function
 
-    ''' <summary>Opens Database on the chosen server: "" when it opens, else the error.</summary>
+    ''' <summary>
+    ''' Opens Database on the chosen server: "" when it opens, else the error. Unpooled, so that a failed
+    ''' try is not handed back again to the connections that follow it.
+    ''' </summary>
     Private Function OpenError(ByVal Database As String) As String
         Try
-            Using Conn As New SqlConnection(ServerConnectString(Database))
+            Using Conn As New SqlConnection(New SqlConnectionStringBuilder(ServerConnectString(Database)) With {.Pooling = False}.ConnectionString)
                 Conn.Open()
             End Using
             Return ""
@@ -77,7 +80,7 @@ Public Class frmCreateAssetDB
                 ConnectString = ServerConnectString("CompulsionAsset")
                 Dim Batch As New System.Text.StringBuilder
                 Dim Count As Integer = 0
-                For Each Line As String In IO.File.ReadAllLines(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(frmCreateAssetDB).Assembly.Location), "AssetDB.sql")).Concat({"GO"})
+                For Each Line As String In IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AssetDB.sql")).Concat({"GO"})
                     If Line.Trim.ToUpper <> "GO" Then
                         Batch.AppendLine(Line)
                     ElseIf Batch.ToString.Trim.Length > 0 Then
