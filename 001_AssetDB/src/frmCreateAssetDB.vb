@@ -2,13 +2,15 @@ Imports System.Data.SqlClient
 Imports Microsoft.Win32
 Public Class frmCreateAssetDB
 
-    Private Sub frmCreateAssetDB_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    ' Each time the wizard opens: whether the recorded settings already reach the database.
+    Private Sub frmCreateAssetDB_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        If Not Me.Visible Then Exit Sub
         InitialSetup = True
         CancelSetup = False
-        DBExist = False
+        DBExist = CheckIfDatabaseExists()
     End Sub
 
-    ' Without a database the program has nothing to show: closing the wizard before it finishes
+    ' Without a database the program has nothing to show: closing the wizard while there is none
     ' tells the caller through CancelSetup.
     Private Sub frmCreateAssetDB_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         InitialSetup = False
