@@ -60,6 +60,7 @@ Public Class ScanTests
 
         Assert.Equal("Contoso Systems", Field("Select Manufacturer from Asset where Computer='" & Host & "'"))
         Assert.Equal("Contoso Core i5 3.0GHz", Field("Select Processor1 from Asset where Computer='" & Host & "'"))
+        Assert.Contains("~Manufacturer changed from nothing To Contoso Systems^", Field("Select History from Asset where Computer='" & Host & "'"))
         Assert.Equal("51200", Field("Select [Free] from DriveHistory where DiskComputer='" & Host & "~C'"))
         Assert.EndsWith(Format(Now, "yyyy/MM/dd") & ",51200", Field("Select History from DriveHistory where DiskComputer='" & Host & "~C'"))
         Assert.Equal("1", Field("Select count(*) from ComputerSoftware C INNER JOIN SoftwareList L ON L.SoftwareInt = C.Software where C.Computer='" & Host & "' and L.SoftwareName='Contoso Editor'"))
