@@ -36,7 +36,7 @@ Public Class CreateAssetDBTests
             Root = Path.GetDirectoryName(Root.TrimEnd("/"c))
         Loop
         Dim Data As String = Path.Combine(Path.GetTempPath(), "wizard-" & Guid.NewGuid().ToString("N"))
-        Dim Start As New ProcessStartInfo(Path.Combine(Root, "stubs", "SqlServer", "bin", "Debug", "net10.0", "SqlServer"), "--user sa --password AssetDB1! --port 14339 --data " & Data)
+        Dim Start As New ProcessStartInfo("dotnet", Path.Combine(Root, "stubs", "SqlServer", "bin", "Debug", "net10.0", "SqlServer.dll") & " --user sa --password AssetDB1! --port 14339 --data " & Data)
         Start.UseShellExecute = False
         Start.RedirectStandardOutput = True
         Dim Before() As Object = {Registry.CurrentUser.OpenSubKey(Settings).GetValue("DBServer"), Registry.LocalMachine.CreateSubKey(Settings).GetValue("DBServer")}
