@@ -47,7 +47,11 @@ Public Class frmCreateAssetDB
 
     Private Sub cmdListServers_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdListServers.Click
         cmbServer.Items.Clear()
-        ListSQLServers(cmbServer, ToolStripStatusLabel1, txtDomain.Text)
+        Try
+            ListSQLServers(cmbServer, ToolStripStatusLabel1, txtDomain.Text)
+        Catch ex As Exception
+            ShowStatus(ex.Message & " : Please enter the server manually (SERVER / SERVER\SQLInstanceName)", Color.Red)
+        End Try
     End Sub
 
     Private Sub optSQL_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optSQL.CheckedChanged
