@@ -19,7 +19,7 @@ Public Class frmSoftwareReportFilter
             ReportSoftwareNew(txtSoftwareFilter.Text, ToolStripStatusLabel1)
         Catch ex As Exception
             ' The report is written; only opening it failed.
-            ToolStripStatusLabel1.Text = ex.Message
+            ToolStripStatusLabel1.Text = Environment.GetEnvironmentVariable("TEMP") & "\CSAssetDB\ReportSoftware.html : " & ex.Message
         End Try
     End Sub
 
