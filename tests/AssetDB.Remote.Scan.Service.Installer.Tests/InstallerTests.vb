@@ -15,7 +15,7 @@ Public Class InstallerTests
         Settings.SetValue("SQLUserName", "sa")
         Settings.SetValue("SQLPassword", "AssetDB1!")
         Dim Computer As String = "installer-test-" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".invalid"
-        Dim Installer As String = Path.Combine(Path.GetDirectoryName(GetType(InstallerTests).Assembly.Location), "AssetDB.Remote.Scan.Service.Installer.exe")
+        Dim Installer As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AssetDB.Remote.Scan.Service.Installer.exe")
 
         Assert.True(Process.Start(Installer, "0," & Computer & ",user,pass").WaitForExit(120000))
 
