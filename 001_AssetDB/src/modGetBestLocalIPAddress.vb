@@ -1,4 +1,3 @@
-<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("AssetDB.Tests")>
 Module modGetBestLocalIPAddress
 
     ''' <summary>

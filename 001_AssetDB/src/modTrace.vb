@@ -1,3 +1,4 @@
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("AssetDB.Tests")>
 Module modTrace
     Public TraceComplete As Boolean
     Public SuccessCount As Integer
