@@ -53,7 +53,7 @@ Public Class RemoteInstallerTests
     End Sub
 
     Private Sub Run(ByVal Computer As String)
-        Dim Installer As String = Path.Combine(Path.GetDirectoryName(GetType(RemoteInstallerTests).Assembly.Location), "AssetDB.Remote.Installer.exe")
+        Dim Installer As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AssetDB.Remote.Installer.exe")
         Assert.True(Process.Start(Installer, "0~" & Computer & "~" & Package).WaitForExit(120000))
     End Sub
 
@@ -79,26 +79,32 @@ Public Class RemoteInstallerTests
             Assert.Contains("File copied " & Source, Responses)
             Assert.DoesNotContain("Copying file : ", Responses)
             Assert.Contains(Rows.Rows.Cast(Of DataRow), Function(R) CStr(R("Response")) = "Package installed successfully" AndAlso CInt(R("Colour")) = Color.LightGreen.ToArgb)
-            Assert.All(Rows.Rows.Cast(Of DataRow), Sub(R) Assert.Equal(0, CInt(R("Failure"))))
+            Assert.All(Rows.Rows.Cast(Of DataRow), Sub(R) Assert.False(CBool(R("Failure"))))
         Finally
             File.Delete(Source)
             If Directory.Exists("\\" & ThisComputer & "\" & Folder) Then Directory.Delete("\\" & ThisComputer & "\" & Folder, True)
         End Try
     End Sub
 
-    ' A failing step ends the package in the failure colour, and the whole run is marked as failed.
+    ' Copying into a folder that is not there fails before the copy: the package stops at that step, ends in the
+    ' failure colour, and the whole run is marked as failed.
     <Fact>
     Public Sub FailingStepIsReportedInFailureColour()
-        AddStep(1, "Copy File", "FileSource", Path.Combine(Path.GetTempPath(), "missing-" & Guid.NewGuid().ToString("N")), "FileDestination", "C$\Temp\never.txt")
-        AddStep(2, "Create Directory", "Directory", "C$\Temp\" & Package.Replace(" ", ""))
+        Dim Folder As String = "\\" & ThisComputer & "\C$\Temp\" & Package.Replace(" ", "")
+        Directory.CreateDirectory(Folder)
+        AddStep(1, "Copy File", "FileSource", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AssetDB.Remote.Installer.exe"), "FileDestination", "C$\Temp\" & Package.Replace(" ", "") & "\missing\never.exe")
+        AddStep(2, "Create Directory", "Directory", "C$\Temp\" & Package.Replace(" ", "") & "\step2")
+        Try
+            Run(ThisComputer)
 
-        Run(ThisComputer)
-
-        Dim Rows As DataTable = History()
-        Dim Last As DataRow = Rows.Rows.Cast(Of DataRow).Single(Function(R) CInt(R("Colour")) = Color.LightSalmon.ToArgb)
-        Assert.StartsWith("Error copying file : Source File does not exist", CStr(Last("Response")))
-        Assert.All(Rows.Rows.Cast(Of DataRow), Sub(R) Assert.Equal(1, CInt(R("Failure"))))
-        Assert.False(Directory.Exists("\\" & ThisComputer & "\C$\Temp\" & Package.Replace(" ", "")))
+            Dim Rows As DataTable = History()
+            Dim Last As DataRow = Rows.Rows.Cast(Of DataRow).Single(Function(R) CInt(R("Colour")) = Color.LightSalmon.ToArgb)
+            Assert.StartsWith("Error copying file : Destination path does not exist : " & Folder & "\missing", CStr(Last("Response")))
+            Assert.All(Rows.Rows.Cast(Of DataRow), Sub(R) Assert.True(CBool(R("Failure"))))
+            Assert.False(Directory.Exists(Folder & "\step2"))
+        Finally
+            Directory.Delete(Folder, True)
+        End Try
     End Sub
 
     ' A registry step and a service step on a stand-in host (tests/hosts, name in /etc/hosts) change that host.
