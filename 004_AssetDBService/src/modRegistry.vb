@@ -47,6 +47,7 @@ Module modRegistry
 
             rk = RemoteRegistryKey.OpenRemoteBaseKey(Hive, Computer).CreateSubKey(Subkey, RegistryKeyPermissionCheck.ReadWriteSubTree)
             rk.SetValue(KeyName, Value)
+            rk.Close()
 
             Return ""
 
