@@ -4,7 +4,7 @@
 //   [registry HKLM\path]                   one registry key, lines Name=value (types: dword:, qword:, expand:, multi:a|b)
 //   [service Name]                         one service (DisplayName, State, StartMode, StartName, AcceptPause,
 //                                          AcceptStop, Dependencies=A,B, ...), also listed as a Win32_Service instance
-// Lines are Name=value; # or ; starts a comment. Service state changes and WMI deletes are written back to the file.
+// Lines are Name=value; # or ; starts a comment. Service state changes, WMI creates and deletes are written back to the file.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -137,6 +137,21 @@ namespace WindowsHost
             lines.RemoveRange(s.Start, s.End - s.Start);
             Sections.Remove(s);
             Shift(s.Start, s.Start - s.End);
+            File.WriteAllLines(FilePath, lines);
+        }
+
+        /// <summary>Adds a section (a created WMI instance or service) at the end and writes the file.</summary>
+        public void Add(string kind, string name, IEnumerable<KeyValuePair<string, string>> values)
+        {
+            var s = new Section { Kind = kind, Name = name, Start = lines.Count };
+            lines.Add("[" + kind + " " + name + "]");
+            foreach (var v in values)
+            {
+                s.Values.Add(v);
+                lines.Add(v.Key + "=" + v.Value);
+            }
+            s.End = lines.Count;
+            Sections.Add(s);
             File.WriteAllLines(FilePath, lines);
         }
 

@@ -2,7 +2,8 @@
 // framework's signatures. Instances come from the stand-in host files (WindowsHost.Host): [wmi Class] sections and
 // [service Name] sections (Win32_Service). Method results are written in an instance as Method.Param=value lines
 // (GetOwner.User, GetOwner.Domain, GetConversionStatus.ConversionStatus, ...); StdRegProv GetStringValue reads the
-// host's registry. A computer with no host file fails as an unreachable one does.
+// host's registry; Win32_Process.Create and Win32_Service.Create add an instance to the file (a process is only
+// recorded, nothing runs), Delete and Terminate remove one. A computer with no host file fails as an unreachable one does.
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -83,14 +84,36 @@ namespace System.Management
             outs["ReturnValue"] = 0u;
             if (Section == null)
             {
-                // a class object: StdRegProv GetStringValue reads the host's registry
                 Host host = Wmi.Open(Path);
+                string cls = Path.Substring(Path.LastIndexOf(':') + 1);
+                if (cls.Equals("Win32_Process", StringComparison.OrdinalIgnoreCase))
+                {
+                    // Create records the process as an instance; nothing runs
+                    string line = Convert.ToString(inParameters["CommandLine"]).Trim();
+                    string file = line.StartsWith("\"") ? line.Substring(1).Split('"')[0] : line.Split(' ')[0];
+                    uint id = 4 + Wmi.Instances(Path, cls, null, null).Cast<ManagementObject>().Select(p => Convert.ToUInt32(p["ProcessId"])).DefaultIfEmpty(1000u).Max();
+                    host.Add("wmi", cls, new[] { Pair("Name", file.Substring(file.LastIndexOfAny(new[] { '\\', '/' }) + 1)), Pair("ProcessId", id.ToString()), Pair("CommandLine", line) });
+                    outs["ProcessId"] = id;
+                    return outs;
+                }
+                if (cls.Equals("Win32_Service", StringComparison.OrdinalIgnoreCase))
+                {
+                    // Create adds a stopped service (23: the service exists); the password is not kept
+                    string name = Convert.ToString(inParameters["Name"]);
+                    if (host.Service(name) != null) outs["ReturnValue"] = 23u;
+                    else host.Add("service", name, inParameters.Props.Where(p => p.Value != null && !p.Key.Equals("Name", StringComparison.OrdinalIgnoreCase)
+                        && !p.Key.Equals("StartPassword", StringComparison.OrdinalIgnoreCase)).Select(p => Pair(p.Key, Convert.ToString(p.Value))).Concat(new[] { Pair("State", "Stopped") }));
+                    return outs;
+                }
+                // StdRegProv GetStringValue reads the host's registry
                 RegistryHive hive = (RegistryHive)unchecked((int)Convert.ToInt64(inParameters["hDefKey"]));
                 using (RegistryKey key = host.OpenRegistry(hive).OpenSubKey((string)inParameters["sSubKeyName"]))
                     outs["sValue"] = key == null ? null : key.GetValue((string)inParameters["sValueName"]) as string;
                 if (outs["sValue"] == null) outs["ReturnValue"] = 2u;
                 return outs;
             }
+            if (methodName.Equals("Delete", StringComparison.OrdinalIgnoreCase) || methodName.Equals("Terminate", StringComparison.OrdinalIgnoreCase))
+                Delete();
             foreach (var v in Section.Values)
                 if (v.Key.StartsWith(methodName + ".", StringComparison.OrdinalIgnoreCase))
                     outs[v.Key.Substring(methodName.Length + 1)] = Wmi.Value(v.Value);
@@ -106,6 +129,11 @@ namespace System.Management
         public void Delete()
         {
             Host.Remove(Section);
+        }
+
+        static KeyValuePair<string, string> Pair(string key, string value)
+        {
+            return new KeyValuePair<string, string>(key, value);
         }
 
         public new void Dispose() { }
