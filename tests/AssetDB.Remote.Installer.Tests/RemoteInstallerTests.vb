@@ -107,22 +107,28 @@ Public Class RemoteInstallerTests
         End Try
     End Sub
 
-    ' A registry step and a service step on a stand-in host (tests/hosts, name in /etc/hosts) change that host.
+    ' A registry step, a service step and a process step on a stand-in host (tests/hosts, name in /etc/hosts) change
+    ' that host; the process step stops the processes of its file name in any case and leaves the others.
     <Fact>
     Public Sub RegistryAndServiceStepsChangeStandInHost()
         Dim HostFile As String = Path.Combine(Environment.GetEnvironmentVariable("ASSETDB_HOSTS"), "rihost1.host")
         File.WriteAllText(HostFile, "# Stand-in host written by the remote installer tests" & vbLf &
             "[registry HKLM\System\CurrentControlSet\Control\ComputerName\ActiveComputerName]" & vbLf & "ComputerName=RIHOST1" & vbLf &
-            "[service Spooler]" & vbLf & "DisplayName=Print Spooler" & vbLf & "State=Running" & vbLf)
+            "[service Spooler]" & vbLf & "DisplayName=Print Spooler" & vbLf & "State=Running" & vbLf &
+            "[wmi Win32_Process]" & vbLf & "Name=Setup.exe" & vbLf & "ProcessId=2000" & vbLf &
+            "[wmi Win32_Process]" & vbLf & "Name=explorer.exe" & vbLf & "ProcessId=1200" & vbLf)
         Dim Value As Integer = New Random().Next(1, 1000000)
         AddStep(1, "Set Registry Key", "RegistryHive", "HKEY_LOCAL_MACHINE", "RegistrySubkey", "SOFTWARE\RITest", "RegistryItem", "Count",
                 "RegistryValue", CStr(Value), "RegistryValueType", "DWord")
         AddStep(2, "Stop Remote Service", "Arguments", "Spooler")
+        AddStep(3, "Stop Remote Running Process(es)", "Filename", "SETUP.EXE")
         Try
             Run("rihost1")
 
             Assert.Equal(Value, RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, "rihost1").OpenSubKey("SOFTWARE\RITest").GetValue("Count"))
             Assert.Contains("State=Stopped", File.ReadAllText(HostFile))
+            Assert.DoesNotContain("Name=Setup.exe", File.ReadAllText(HostFile))
+            Assert.Contains("Name=explorer.exe", File.ReadAllText(HostFile))
         Finally
             File.Delete(HostFile)
         End Try
