@@ -2,8 +2,8 @@
 // framework's signatures. Instances come from the stand-in host files (WindowsHost.Host): [wmi Class] sections and
 // [service Name] sections (Win32_Service). Method results are written in an instance as Method.Param=value lines
 // (GetOwner.User, GetOwner.Domain, GetConversionStatus.ConversionStatus, ...); StdRegProv GetStringValue reads the
-// host's registry; Win32_Process.Create and Win32_Service.Create add an instance to the file (a process is only
-// recorded, nothing runs), Delete and Terminate remove one. A computer with no host file fails as an unreachable one does.
+// host's registry; Win32_Process.Create runs nothing and answers a new process id (the
+// program has ended at once), Win32_Service.Create adds a stopped service to the file, Delete and Terminate remove one. A computer with no host file fails as an unreachable one does.
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -88,12 +88,8 @@ namespace System.Management
                 string cls = Path.Substring(Path.LastIndexOf(':') + 1);
                 if (cls.Equals("Win32_Process", StringComparison.OrdinalIgnoreCase))
                 {
-                    // Create records the process as an instance; nothing runs
-                    string line = Convert.ToString(inParameters["CommandLine"]).Trim();
-                    string file = line.StartsWith("\"") ? line.Substring(1).Split('"')[0] : line.Split(' ')[0];
-                    uint id = 4 + Wmi.Instances(Path, cls, null, null).Cast<ManagementObject>().Select(p => Convert.ToUInt32(p["ProcessId"])).DefaultIfEmpty(1000u).Max();
-                    host.Add("wmi", cls, new[] { Pair("Name", file.Substring(file.LastIndexOfAny(new[] { '\\', '/' }) + 1)), Pair("ProcessId", id.ToString()), Pair("CommandLine", line) });
-                    outs["ProcessId"] = id;
+                    // Create runs nothing: the program ends at once, under a process id no running process has
+                    outs["ProcessId"] = 4 + Wmi.Instances(Path, cls, null, null).Cast<ManagementObject>().Select(p => Convert.ToUInt32(p["ProcessId"])).DefaultIfEmpty(1000u).Max();
                     return outs;
                 }
                 if (cls.Equals("Win32_Service", StringComparison.OrdinalIgnoreCase))
