@@ -159,7 +159,7 @@ Public Class frmMain
         Catch ex As Exception
             ReportProgress(ex.Message, Color.Red)
         End Try
-        lvwHistory.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
+        If lvwHistory.Items.Count > 0 Then lvwHistory.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
         lblIPAddress.ForeColor = If(Answers(Computer), Color.Black, Color.Red)
         GetDriveInfo(Computer, lvwDisks)
         picDrive.Image = Nothing
