@@ -102,6 +102,20 @@ Public Class MainWindowTests
         Assert.NotNull(Window.picDrive.Image)
     End Sub
 
+    ' Every history entry, the first included, becomes a row of the sheet below the headers.
+    <Fact>
+    Public Sub DiskHistoryReachesTheSheet()
+        SingleCommand("Insert into DriveHistory (DiskComputer, DriveComputer, [Size], History) values ('MAINWIN-ALPHA~C', 'MAINWIN-ALPHA', '100000', '2024/01/01,60000^2024/02/01,50000')")
+        Dim Sheets() As String = IO.Directory.GetFiles(Environ("TEMP"), "Excel-*.csv")
+
+        ReportDiskHist("MAINWIN-ALPHA", "C", "100000")
+
+        Dim Rows() As String = IO.File.ReadAllLines(IO.Directory.GetFiles(Environ("TEMP"), "Excel-*.csv").Except(Sheets).Single)
+        Assert.Equal(3, Rows.Length)
+        Assert.Contains("60000", Rows(1))
+        Assert.Contains("50000", Rows(2))
+    End Sub
+
     ' Records split on "^", fields on "§", six columns.
     <Fact>
     Public Sub SplitSoftwareFillsSixColumns()
