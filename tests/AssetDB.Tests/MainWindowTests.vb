@@ -162,6 +162,25 @@ Public Class MainWindowTests
         End Using
     End Sub
 
+    ' Scan Now sets the ScanNow flag of the remote scan service and starts it, by the name 004's installer registers.
+    <Fact>
+    Public Sub ScanNowStartsTheAssetDBService()
+        Dim Hosts As String = IO.Path.Combine(IO.Path.GetTempPath(), "mainwin-hosts-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(Hosts)
+        IO.File.WriteAllText(IO.Path.Combine(Hosts, "pc02.host"), "[service AssetDB Service]" & vbLf & "State=Stopped" & vbLf & vbLf &
+                             "[registry HKLM\SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters]" & vbLf & "ScanNow=0" & vbLf)
+        Dim Before As String = Environment.GetEnvironmentVariable("ASSETDB_HOSTS")
+        Environment.SetEnvironmentVariable("ASSETDB_HOSTS", Hosts)
+        Try
+            modSetScanNow.ScanNow("pc02")
+
+            Assert.Contains("State=Running", IO.File.ReadAllText(IO.Path.Combine(Hosts, "pc02.host")))
+            Assert.Equal("1", RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, "pc02").OpenSubKey("SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters").GetValue("ScanNow"))
+        Finally
+            Environment.SetEnvironmentVariable("ASSETDB_HOSTS", Before)
+        End Try
+    End Sub
+
     ' "hwnd,computer,ConnectString,-u|,number", as MachineInfo splits it on commas.
     <Fact>
     Public Sub MachineInfoCommandLine()
