@@ -128,6 +128,7 @@ Public Class frmMain
     ''' <summary>Fills every pane for the computer; an offline one (lblIPAddress red) shows its database values.</summary>
     Public Sub ShowComputer(ByVal Computer As String)
         Me.Cursor = Cursors.WaitCursor
+        ReportProgress("Loading " & Computer, Color.Black)
         For Each LV As ListView In {lvwHistory, lvwSoftware, lvwServices, lvwPrinters, lvwShares, lvwMappedDrives, lvwOpenFiles, lvwSNMPInterfaces}
             LV.Items.Clear()
         Next
