@@ -30,6 +30,8 @@ Public Class frmMain
         GetConnectionString()
         If CheckIfDatabaseExists() = False Then
             frmCreateAssetDB.ShowDialog()
+            ' Without a database the program has nothing to show.
+            If CancelSetup Then End
             GetConnectionString()
         End If
         Try
