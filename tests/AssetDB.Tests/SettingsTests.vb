@@ -1,0 +1,54 @@
+Imports System.IO
+Imports Microsoft.Win32
+Imports Xunit
+
+' The settings every part reads, and a file uploaded into ClientFiles, against the SQL Server stand-in.
+<Collection("AssetDB database")>
+Public Class SettingsTests
+
+    Private Const Settings As String = "Software\Compulsion\AssetDB"
+
+    ' DBServer comes from HKCU, and from HKLM when HKCU has none.
+    <Fact>
+    Public Sub ServerFallsBackFromCurrentUserToLocalMachine()
+        Dim User As RegistryKey = Registry.CurrentUser.CreateSubKey(Settings)
+        Dim Machine As RegistryKey = Registry.LocalMachine.CreateSubKey(Settings)
+        Dim MachineServer As Object = Machine.GetValue("DBServer")
+        Try
+            User.SetValue("DBServer", "127.0.0.1")
+            Machine.SetValue("DBServer", "machine-server")
+            GetConnectionString()
+            Assert.StartsWith("Data Source=127.0.0.1;Initial Catalog=CompulsionAsset;User Id=sa;Password=AssetDB1!", ConnectString)
+            User.DeleteValue("DBServer")
+            GetConnectionString()
+            Assert.StartsWith("Data Source=machine-server;Initial Catalog=CompulsionAsset;", ConnectString)
+        Finally
+            User.SetValue("DBServer", "127.0.0.1")
+            If MachineServer Is Nothing Then Machine.DeleteValue("DBServer", False) Else Machine.SetValue("DBServer", MachineServer)
+            GetConnectionString()
+        End Try
+    End Sub
+
+    ' SQLUpload stores the whole file through parameters; it reads back byte for byte.
+    <Fact>
+    Public Sub UploadedFileReadsBackByteForByte()
+        Dim Name As String = "upload-" & Guid.NewGuid().ToString("N") & ".bin"
+        Dim FilePath As String = Path.Combine(Path.GetTempPath(), Name)
+        Dim Data(70000) As Byte
+        Call New Random(7).NextBytes(Data)
+        File.WriteAllBytes(FilePath, Data)
+        GetConnectionString()
+
+        Assert.False(SQLUpload(Name, FilePath, "1.2.3.4"))
+
+        Dim Reader As SqlClient.SqlDataReader = GetSQLDataReader("Select FileData, FileSize, FileVersion from ClientFiles where Filename = '" & Name & "'")
+        Assert.True(Reader.Read())
+        Assert.Equal(Data, CType(Reader(0), Byte()))
+        Assert.Equal(Data.Length, CInt(Reader(1)))
+        Assert.Equal("1.2.3.4", CStr(Reader(2)))
+        Reader.Close()
+        SingleCommand("Delete from ClientFiles where Filename = '" & Name & "'")
+        File.Delete(FilePath)
+    End Sub
+
+End Class
