@@ -170,15 +170,16 @@ Try_again:
     ''' any existing file. Errors are logged and not raised.
     ''' </summary>
     Public Sub SaveSQLFile(ByVal DestinationPath As String, ByVal FileName As String)
-        Dim DataReader As SqlDataReader = Nothing
+        Dim Conn As SqlConnection = Nothing
         Try
-            DataReader = GetSQLDataReader("Select FileData from ClientFiles where Filename = '" & Replace(FileName, "'", "''") & "'")
-            DataReader.Read()
-            File.WriteAllBytes(DestinationPath, CType(DataReader.Item(0), Byte()))
+            Conn = OpenDatabaseConnection()
+            Dim Cmd As New SqlCommand("Select FileData from ClientFiles where Filename = @Filename", Conn)
+            Cmd.Parameters.AddWithValue("@Filename", FileName)
+            File.WriteAllBytes(DestinationPath, CType(Cmd.ExecuteScalar(), Byte()))
         Catch ex As Exception
             EventLog.WriteEntry("AssetDB - MachineInfo", "Error in SaveSQLFile : " & ex.Message)
         Finally
-            If DataReader IsNot Nothing Then DataReader.Close()
+            If Conn IsNot Nothing Then Conn.Close()
         End Try
     End Sub
 
