@@ -83,7 +83,10 @@ Module modUpdateDB
     ''' The History stored now, so each note is appended to the notes written before it.
     ''' </summary>
     Private Function AssetHistory(ByVal Scan As ScanDetails) As String
-        Return GetSQLField(Scan.Computer, "Select History from Asset where Computer='" & DoubleQuoteIt(Scan.Computer) & "'")
+        Using Conn As SqlClient.SqlConnection = OpenDatabaseConnection(), Cmd As New SqlClient.SqlCommand("Select History from Asset where Computer = @Computer", Conn)
+            Cmd.Parameters.AddWithValue("@Computer", Scan.Computer)
+            Return Cmd.ExecuteScalar() & ""
+        End Using
     End Function
 
 #End Region
