@@ -1871,7 +1871,7 @@ Module modMachineInfo
 
                     Catch ex As Exception
                         'shouldnt happen - but just in case we have a problem with updating the service remotely - report the error and carry on
-                        If Left(ex.Message, 50) = "Service CSAssetDBScanner was not found on computer" Then
+                        If Left(ex.Message, 50) = "Service AssetDB Service was not found on computer " Then
                         Else
 
                             ReportScanError(Scan.Computer, "n/a", "Error updating MachineInfo.exe", ex.Message, "", Scan)
