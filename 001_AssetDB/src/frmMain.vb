@@ -423,24 +423,12 @@ Public Class frmMain
         frmDeployRemoteScanService.Show()
     End Sub
 
-    Private Sub mnuRemoteScanService_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRemoteScanService.Click
-        frmRemoteScanService.Show()
-    End Sub
-
 #End Region
 
 #Region "Computer menu"
 
     Private Sub mnuRefreshList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRefreshList.Click
         ListComputers()
-    End Sub
-
-    Private Sub mnuComputerReport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuComputerReport.Click
-        frmComputerReport.Show()
-    End Sub
-
-    Private Sub mnuMemoryConfig_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuMemoryConfig.Click
-        frmMemoryConfig.Show()
     End Sub
 
     ''' <summary>Wakes each adapter of the computer recorded in NetworkAdapters.</summary>
@@ -585,10 +573,6 @@ Public Class frmMain
         If lblEmailAddress.Text <> "" Then Process.Start("mailto:" & lblEmailAddress.Text)
     End Sub
 
-    Private Sub mnuGroups_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuGroups.Click
-        frmGroups.Show()
-    End Sub
-
 #End Region
 
 #Region "Other menus"
@@ -615,10 +599,6 @@ Public Class frmMain
         Me.Close()
     End Sub
 
-    Private Sub mnuArchiveOld_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuArchiveOld.Click
-        frmArchiveOldRecords.Show()
-    End Sub
-
     Private Sub mnuDeleteOld_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDeleteOld.Click
         Dim DeleteForm As New frmArchiveOldRecords
         DeleteForm.Text = "Delete Old Records"
@@ -634,7 +614,7 @@ Public Class frmMain
         SytavioExcel()
     End Sub
 
-    Private Sub OpenForm_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDeleteDuplicates.Click, mnuSoftwareReport.Click, mnuLicences.Click, mnuSDReport.Click, mnuPingGraph.Click, mnuPingMonitor.Click, mnuTrace.Click, mnuNCheckRange.Click, mnuFindWindows9x.Click, mnuSizeCalculator.Click, mnuSNMPCommunities.Click, mnuSoftwareDeployment.Click, mnuAbout.Click
+    Private Sub OpenForm_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDeleteDuplicates.Click, mnuSoftwareReport.Click, mnuLicences.Click, mnuSDReport.Click, mnuPingGraph.Click, mnuPingMonitor.Click, mnuTrace.Click, mnuNCheckRange.Click, mnuFindWindows9x.Click, mnuSizeCalculator.Click, mnuSNMPCommunities.Click, mnuSoftwareDeployment.Click, mnuAbout.Click, mnuRemoteScanService.Click, mnuComputerReport.Click, mnuMemoryConfig.Click, mnuGroups.Click, mnuArchiveOld.Click
         Dim ToOpen As Form = Nothing
         Select Case True
             Case sender Is mnuDeleteDuplicates : ToOpen = frmDeleteDuplicateSerialNumbers
@@ -650,6 +630,11 @@ Public Class frmMain
             Case sender Is mnuSNMPCommunities : ToOpen = frmSNMPCommunities
             Case sender Is mnuSoftwareDeployment : ToOpen = frmSoftwareDeployment
             Case sender Is mnuAbout : ToOpen = frmAbout
+            Case sender Is mnuRemoteScanService : ToOpen = frmRemoteScanService
+            Case sender Is mnuComputerReport : ToOpen = frmComputerReport
+            Case sender Is mnuMemoryConfig : ToOpen = frmMemoryConfig
+            Case sender Is mnuGroups : ToOpen = frmGroups
+            Case sender Is mnuArchiveOld : ToOpen = frmArchiveOldRecords
         End Select
         ToOpen.Show()
         ToOpen.BringToFront()
