@@ -94,7 +94,7 @@ Public Class frmLicence
     ''' Acts on the first selected row. ctxSoftware_Opening enables this menu only for a single
     ''' selection.
     ''' </summary>
-    Private Sub SetLicenceState(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub SetLicenceState(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles SetLicenceToolStripMenuItem.DropDownItemClicked
         Try
             modSQL.SingleCommand("Update SoftwareList set Licenced = '" & GetLicenceCode(e.ClickedItem.Text) & "' where SoftwareInt ='" & lvwSoftware.SelectedItems(0).Text & "'")
             lvwSoftware.SelectedItems(0).SubItems(6).Text = e.ClickedItem.Text
@@ -106,7 +106,7 @@ Public Class frmLicence
     ''' Acts on the first selected row only, as with the licence menu. The clicked text is mapped
     ''' back to its code through ApprovalCodes.
     ''' </summary>
-    Private Sub SetApprovalState(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub SetApprovalState(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles SetApprovalToolStripMenuItem.DropDownItemClicked
         Try
             modSQL.SingleCommand("Update SoftwareList set Approval = '" & GetApprovalCode(e.ClickedItem.Text) & "' where SoftwareInt ='" & lvwSoftware.SelectedItems(0).Text & "'")
             lvwSoftware.SelectedItems(0).SubItems(5).Text = e.ClickedItem.Text
@@ -126,7 +126,6 @@ Public Class frmLicence
             If modSQL.SafeDataReader(SQLReader) = True Then
                 While SQLReader.Read = True
                     Me.SetApprovalToolStripMenuItem.DropDownItems.Add(modSQL.SafeDataItem(SQLReader, "Status"))
-                    AddHandler SetApprovalToolStripMenuItem.DropDownItemClicked, AddressOf SetApprovalState
                 End While
             End If
         Catch ex As Exception
@@ -151,7 +150,6 @@ Public Class frmLicence
             If modSQL.SafeDataReader(SQLReader) = True Then
                 While SQLReader.Read = True
                     Me.SetLicenceToolStripMenuItem.DropDownItems.Add(modSQL.SafeDataItem(SQLReader, "Status"))
-                    AddHandler SetLicenceToolStripMenuItem.DropDownItemClicked, AddressOf SetLicenceState
                 End While
             End If
         Catch ex As Exception
@@ -694,7 +692,7 @@ Public Class frmLicence
 
     End Sub
 
-    Private Sub mnuSoftwareDeploymentItem_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub mnuSoftwareDeploymentItem_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles DeploySoftwareToListToolStripMenuItem.DropDownItemClicked
         On Error Resume Next
         If Me.DeploySoftwareToListToolStripMenuItem.Visible = False Then Exit Sub
 
@@ -716,7 +714,7 @@ Public Class frmLicence
         End If
     End Sub
 
-    Private Sub mnuSingleDeployment(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
+    Private Sub mnuSingleDeployment(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles DeploySoftwareToSelectedComputerToolStripMenuItem.DropDownItemClicked
         If lvwComputers.SelectedItems.Count = 1 Then
             On Error Resume Next
             If Me.DeploySoftwareToSelectedComputerToolStripMenuItem.Visible = False Then Exit Sub
@@ -772,12 +770,10 @@ Public Class frmLicence
                     If SQLReader("PackageName") Is System.DBNull.Value = False Then
                         PackageName = SQLReader("PackageName")
                         Me.DeploySoftwareToListToolStripMenuItem.DropDownItems.Add(SQLReader("PackageName"))
-                        AddHandler Me.DeploySoftwareToListToolStripMenuItem.DropDownItemClicked, AddressOf mnuSoftwareDeploymentItem_Click
                         DeploySoftwareToListToolStripMenuItem.DropDownItems(itemcount).Tag = SQLReader("PackageName")
                         If lvwComputers.SelectedItems.Count = 1 Then
                             Me.DeploySoftwareToSelectedComputerToolStripMenuItem.Enabled = True
                             Me.DeploySoftwareToSelectedComputerToolStripMenuItem.DropDownItems.Add(SQLReader("PackageName"))
-                            AddHandler Me.DeploySoftwareToSelectedComputerToolStripMenuItem.DropDownItemClicked, AddressOf mnuSingleDeployment
                             DeploySoftwareToSelectedComputerToolStripMenuItem.DropDownItems(itemcount).Tag = SQLReader("PackageName")
                         Else
                             Me.DeploySoftwareToSelectedComputerToolStripMenuItem.Enabled = False
