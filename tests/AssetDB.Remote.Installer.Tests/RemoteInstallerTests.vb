@@ -14,13 +14,17 @@ Public Class RemoteInstallerTests
     ReadOnly ThisComputer As String = Environment.GetEnvironmentVariable("COMPUTERNAME")
 
     Public Sub New()
-        Dim Settings As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB")
-        Settings.SetValue("DBServer", "127.0.0.1")
-        Settings.SetValue("ConnectStringType", "SQL Authenication")
-        Settings.SetValue("SQLUserName", "sa")
-        Settings.SetValue("SQLPassword", "AssetDB1!")
+        ' Closing the keys writes them to disk for the installer's own process
+        Using Settings As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB")
+            Settings.SetValue("DBServer", "127.0.0.1")
+            Settings.SetValue("ConnectStringType", "SQL Authenication")
+            Settings.SetValue("SQLUserName", "sa")
+            Settings.SetValue("SQLPassword", "AssetDB1!")
+        End Using
         ' A run on this computer takes the connect string of the scan service
-        Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters").SetValue("ConnectString", ConnectString & "Application Name=AssetDB")
+        Using Service As RegistryKey = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters")
+            Service.SetValue("ConnectString", ConnectString & "Application Name=AssetDB")
+        End Using
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

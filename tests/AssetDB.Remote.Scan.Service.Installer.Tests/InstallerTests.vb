@@ -14,6 +14,8 @@ Public Class InstallerTests
         Settings.SetValue("ConnectStringType", "SQL Authenication")
         Settings.SetValue("SQLUserName", "sa")
         Settings.SetValue("SQLPassword", "AssetDB1!")
+        ' Closing the key writes it to disk for the installer's own process
+        Settings.Close()
         Dim Computer As String = "installer-test-" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".invalid"
         Dim Installer As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AssetDB.Remote.Scan.Service.Installer.exe")
 
