@@ -29,6 +29,16 @@ Public Class SettingsTests
         End Try
     End Sub
 
+    ' With no communities set the editor lists none, so the first one added is not saved after an empty one.
+    <Fact>
+    Public Sub CommunityEditorListsNoEmptyCommunity()
+        Registry.CurrentUser.CreateSubKey(Settings).SetValue("SNMPCommunities", "")
+        Using Editor As New frmSNMPCommunities
+            Editor.Show()
+            Assert.Equal(0, Editor.lstCommunities.Items.Count)
+        End Using
+    End Sub
+
     ' SQLUpload stores the whole file through parameters; it reads back byte for byte.
     <Fact>
     Public Sub UploadedFileReadsBackByteForByte()
