@@ -102,7 +102,7 @@ Public Class frmDeployNow
                 ' The helper gets the hidden box's window handle so it can report back into
                 ' txtReturnBox.
                 info.Arguments = txtReturnBox.Handle.ToString() & "~" & Computer & "~" & Package
-                info.FileName = Application.StartupPath & "\AssetDB.remote.installer.exe"
+                info.FileName = IO.Path.Combine(Application.StartupPath, "AssetDB.Remote.Installer.exe")
                 ' A failed launch is ignored and the computer gets no tree node.
                 PIDArray.Add(Process.Start(info))
             Catch ex As Exception

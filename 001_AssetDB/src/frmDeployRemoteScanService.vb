@@ -115,7 +115,7 @@ Public Class frmDeployRemoteScanService
             ' The installer gets the hidden text box's window handle so it can write progress into
             ' it, and each write raises txtReturnBox_TextChanged.
             OpenInfo.Arguments = txtReturnBox.Handle.ToString & "," & Computer & "," & RemoteScanUserName & "," & RemoteScanPassword
-            OpenInfo.FileName = Application.StartupPath & "\AssetDB.Remote.Scan.Service.Installer.exe"
+            OpenInfo.FileName = IO.Path.Combine(Application.StartupPath, "AssetDB.Remote.Scan.Service.Installer.exe")
 
             ' Started processes are kept in PIDArray, and stopping does not end them.
             PIDArray.Add(System.Diagnostics.Process.Start(OpenInfo))

@@ -201,7 +201,7 @@ ComputerMatched:
 
                     ' Arguments are passed to the installer as one tilde-delimited string.
                     Installinfo.Arguments = "0~" & Computer & "~" & PackageName
-                    Installinfo.FileName = Application.StartupPath & "\AssetDB.remote.installer.exe"
+                    Installinfo.FileName = IO.Path.Combine(Application.StartupPath, "AssetDB.Remote.Installer.exe")
                     If DebugMI = True Then
                         DebugOut(Computer, "Installing required package : " & PackageName & vbNewLine & Installinfo.Arguments)
                     End If

@@ -32,7 +32,7 @@ Module modRemoteService
             Dim OpenInfo As New ProcessStartInfo
             OpenInfo.Arguments = "0," & Computer & "," & GetSQLField(Computer, "Select Value from [Parameters] where xsetting ='RemoteScanningUsername'") & "," & _
                 DecryptPassword(GetSQLField(Computer, "Select Value from [Parameters] where xsetting ='RemoteScanningPassword'"))
-            OpenInfo.FileName = Application.StartupPath & "\AssetDB.Remote.Scan.Service.Installer.exe"
+            OpenInfo.FileName = IO.Path.Combine(Application.StartupPath, "AssetDB.Remote.Scan.Service.Installer.exe")
             Process.Start(OpenInfo)
         Catch ex As Exception
             If DebugMI = True Then DebugOut(Computer, "Error in DeployRemoteScanService : " & ex.Message)
