@@ -50,6 +50,11 @@ Public Class FormAddStep
         End Try
     End Sub
 
+    ' The caller opens the default instance for every new step, so a closed form starts afresh.
+    Private Sub FormAddStep_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        Me.Dispose()
+    End Sub
+
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         PackageToUpdate = ""
         Me.Close()
