@@ -12,12 +12,7 @@ Public Class MainWindowTests
     Private ReadOnly Window As frmMain
 
     Public Sub New()
-        Dim Key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB")
-        Key.SetValue("DBServer", "127.0.0.1")
-        Key.SetValue("ConnectStringType", "SQL Authenication")
-        Key.SetValue("SQLUserName", "sa")
-        Key.SetValue("SQLPassword", "AssetDB1!")
-        GetConnectionString()
+        UseTestDatabase()
         For Each Table As String In {"Asset where Computer", "DriveHistory where DriveComputer", "Software where SoftComputer"}
             SingleCommand("Delete from " & Table & " like 'MAINWIN-%'")
         Next

@@ -8,6 +8,10 @@ Public Class SettingsTests
 
     Private Const Settings As String = "Software\Compulsion\AssetDB"
 
+    Public Sub New()
+        UseTestDatabase()
+    End Sub
+
     ' DBServer comes from HKCU, and from HKLM when HKCU has none.
     <Fact>
     Public Sub ServerFallsBackFromCurrentUserToLocalMachine()
@@ -47,7 +51,6 @@ Public Class SettingsTests
         Dim Data(70000) As Byte
         Call New Random(7).NextBytes(Data)
         File.WriteAllBytes(FilePath, Data)
-        GetConnectionString()
 
         Assert.False(SQLUpload(Name, FilePath, "1.2.3.4"))
 

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports Microsoft.Win32
 Imports Xunit
 
 ' The software report, the deployment step editor, SNMP decoding and the trace, against the SQL Server stand-in
@@ -8,12 +7,7 @@ Imports Xunit
 Public Class ToolsTests
 
     Public Sub New()
-        Dim Key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB")
-        Key.SetValue("DBServer", "127.0.0.1")
-        Key.SetValue("ConnectStringType", "SQL Authenication")
-        Key.SetValue("SQLUserName", "sa")
-        Key.SetValue("SQLPassword", "AssetDB1!")
-        GetConnectionString()
+        UseTestDatabase()
     End Sub
 
     ' Three computers with one program, two licences; a program hidden from reports is left out; the filter keeps
