@@ -148,7 +148,7 @@ Public Class frmEditCommands
         SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", ProgramParameters, txtParameters.Text)
         SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", CaptionKey, txtCaption.Text)
         ' The command GetToolCommands reads: the Directory box alone, or directory\program parameters.
-        SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", ProgramKey, If(txtProgram.Text = "", txtDirectory.Text, txtDirectory.Text + "\" + txtProgram.Text + " " + txtParameters.Text))
+        SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", ProgramKey, If(txtProgram.Text = "", txtDirectory.Text, txtDirectory.Text & "\" & txtProgram.Text & " " & txtParameters.Text))
         If Me.CheckBox1.Checked = True Then
             ' Stored as "1" or "0" so FillBoxes can read it back through Val.
             SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", EnabledKey, "1")

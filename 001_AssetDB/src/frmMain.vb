@@ -118,9 +118,17 @@ Public Class frmMain
     End Sub
 
     ''' <summary>The selected computers, or every computer in the list when none is selected.</summary>
-    Private Function ChosenItems() As List(Of ListViewItem)
-        If lvwComputers.SelectedItems.Count > 0 Then Return lvwComputers.SelectedItems.Cast(Of ListViewItem).ToList
-        Return lvwComputers.Items.Cast(Of ListViewItem).ToList
+    Private Function ChosenItems() As ArrayList
+        If lvwComputers.SelectedItems.Count > 0 Then Return New ArrayList(lvwComputers.SelectedItems)
+        Return New ArrayList(lvwComputers.Items)
+    End Function
+
+    ''' <summary>The computer names of the items.</summary>
+    Private Function ComputerNames(ByVal Items As IEnumerable) As List(Of String)
+        ComputerNames = New List(Of String)
+        For Each Item As ListViewItem In Items
+            ComputerNames.Add(Item.Text)
+        Next
     End Function
 
 #End Region
@@ -334,7 +342,9 @@ Public Class frmMain
 
     ''' <summary>Scans still running, those started here or any MachineInfo process found.</summary>
     Public Function RunningScans() As Integer
-        ScanProcesses.RemoveAll(Function(P) P.HasExited)
+        For Each P As Process In ScanProcesses.ToArray
+            If P.HasExited Then ScanProcesses.Remove(P)
+        Next
         Return Math.Max(ScanProcesses.Count, GetMIProcessCount())
     End Function
 
@@ -378,11 +388,11 @@ Public Class frmMain
     End Sub
 
     Private Sub mnuScanSelected_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScanSelected.Click, mnuScanSelectedUser.Click
-        ScanComputers(lvwComputers.SelectedItems.Cast(Of ListViewItem).Select(Function(Item) Item.Text).ToList, sender Is mnuScanSelectedUser)
+        ScanComputers(ComputerNames(lvwComputers.SelectedItems), sender Is mnuScanSelectedUser)
     End Sub
 
     Private Sub mnuScanAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScanAll.Click
-        ScanComputers(lvwComputers.Items.Cast(Of ListViewItem).Select(Function(Item) Item.Text).ToList, False)
+        ScanComputers(ComputerNames(lvwComputers.Items), False)
     End Sub
 
     Private Sub mnuStopScan_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStopScan.Click
@@ -419,7 +429,7 @@ Public Class frmMain
     End Sub
 
     Private Sub mnuDeployRemoteScanService_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDeployRemoteScanService.Click
-        DeployRemoteScanService = lvwComputers.SelectedItems.Cast(Of ListViewItem).Select(Function(Item) Item.Text).ToArray
+        DeployRemoteScanService = ComputerNames(lvwComputers.SelectedItems).ToArray
         frmDeployRemoteScanService.Show()
     End Sub
 

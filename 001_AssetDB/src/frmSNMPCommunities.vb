@@ -28,9 +28,9 @@ Public Class frmSNMPCommunities
         ' Key and value name must match SaveCommunities.
         Dim sCommunities As String = modRegistry.GetString("", Microsoft.Win32.RegistryHive.CurrentUser, "Software\Compulsion\AssetDB", "SNMPCommunities", False)
         ' Entries are stored joined by ";", so a name containing ";" reloads as several entries.
-        Dim sSplit() As String = sCommunities.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim sSplit() As String = Split(sCommunities, ";")
         For X = 0 To UBound(sSplit)
-            lstCommunities.Items.Add(sSplit(X))
+            If sSplit(X) <> "" Then lstCommunities.Items.Add(sSplit(X))
         Next
     End Sub
 

@@ -12,9 +12,13 @@ Module modTrace
     ''' with the router that answered. The first hop that reaches the address ends the trace.
     ''' </summary>
     Public Sub TraceNewThread(ByVal Address As String, ByVal LV As ListView, ByVal Item As ListViewItem, ByVal Hop As Integer, ByVal NoNameLookup As Boolean, ByVal Destination As String)
-        Dim t As New Threading.Thread(Sub() TraceHop(Address, LV, Item, Hop, NoNameLookup))
+        Dim t As New Threading.Thread(AddressOf TraceHopThread)
         t.IsBackground = True
-        t.Start()
+        t.Start(New Object() {Address, LV, Item, Hop, NoNameLookup})
+    End Sub
+
+    Private Sub TraceHopThread(ByVal Parameters As Object)
+        TraceHop(Parameters(0), Parameters(1), Parameters(2), Parameters(3), Parameters(4))
     End Sub
 
     Private Sub TraceHop(ByVal Address As String, ByVal LV As ListView, ByVal Item As ListViewItem, ByVal Hop As Integer, ByVal NoNameLookup As Boolean)

@@ -339,7 +339,7 @@ Public Class frmScanLogViewer
         Busy = True
         lvwErrors.BeginUpdate()
         Dim Item As ListViewItem
-        For Each Item In lvwErrors.Items.Cast(Of ListViewItem).ToArray
+        For Each Item In New ArrayList(lvwErrors.Items)
             If Item.BackColor = xColor Then
                 DeleteEntry(Item)
                 lvwErrors.Items.Remove(Item)
@@ -381,7 +381,7 @@ Public Class frmScanLogViewer
         Busy = True
 
         Dim Item As ListViewItem
-        For Each Item In lvwErrors.Items.Cast(Of ListViewItem).ToArray
+        For Each Item In New ArrayList(lvwErrors.Items)
             If Item.Selected = True Then DeleteEntry(Item)
         Next
 

@@ -55,7 +55,12 @@ Public Class ClassPackageDeployer
             CheckComputerName(Computer, IPAddress)
             If xPackage.Methods Is Nothing Then Throw New Exception("Package has no steps")
 
-            For Each ThisStep As Method In xPackage.Methods.OrderBy(Function(M) M.StepOrder)
+            Dim StepOrders(UBound(xPackage.Methods)) As Integer
+            For i As Integer = 0 To UBound(StepOrders)
+                StepOrders(i) = xPackage.Methods(i).StepOrder
+            Next
+            Array.Sort(StepOrders, xPackage.Methods)
+            For Each ThisStep As Method In xPackage.Methods
                 If RunMethod(ThisStep) = False Then Exit Sub
             Next
             RaiseEvent Progress(Computer, "Package installed successfully", Color.LightGreen)
@@ -96,7 +101,13 @@ Public Class ClassPackageDeployer
                 If Kind = RegistryValueKind.DWord Then Value = CInt(M.RegistryValue)
                 If Kind = RegistryValueKind.QWord Then Value = CLng(M.RegistryValue)
                 If Kind = RegistryValueKind.MultiString Then Value = Split(M.RegistryValue, ";")
-                If Kind = RegistryValueKind.Binary Then Value = Enumerable.Range(0, Len(M.RegistryValue) \ 2).Select(Function(i) Convert.ToByte(M.RegistryValue.Substring(i * 2, 2), 16)).ToArray
+                If Kind = RegistryValueKind.Binary Then
+                    Dim Bytes(Len(M.RegistryValue) \ 2 - 1) As Byte
+                    For i As Integer = 0 To UBound(Bytes)
+                        Bytes(i) = Convert.ToByte(M.RegistryValue.Substring(i * 2, 2), 16)
+                    Next
+                    Value = Bytes
+                End If
                 Dim Key As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(GetHive(M.RegistryHive), Computer).CreateSubKey(M.RegistrySubKey)
                 Key.SetValue(M.RegistryItem, Value, Kind)
                 Key.Close()
@@ -199,8 +210,13 @@ Public Class ClassPackageDeployer
                 If CInt(Result("ReturnValue")) <> 0 Then Throw New Exception("Error starting program : " & Result("ReturnValue"))
                 RaiseEvent Progress(Computer, "This program was started with a process ID of : " & Result("ProcessId"), Color.LightBlue)
                 If M.WaitForProgramCompletion Then
-                    Do While Processes.GetInstances.Cast(Of ManagementObject).Any(Function(P) CStr(P("ProcessId")) = CStr(Result("ProcessId")))
-                        Threading.Thread.Sleep(1000)
+                    Dim Running As Boolean = True
+                    Do While Running
+                        Running = False
+                        For Each P As ManagementObject In Processes.GetInstances
+                            If CStr(P("ProcessId")) = CStr(Result("ProcessId")) Then Running = True
+                        Next
+                        If Running Then Threading.Thread.Sleep(1000)
                     Loop
                     RaiseEvent Progress(Computer, "Program has completed", Color.LightBlue)
                 End If
