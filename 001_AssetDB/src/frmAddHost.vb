@@ -99,7 +99,7 @@ Public Class frmAddHost
         End If
     End Function
 
-    Private Sub txtHostName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub txtHostName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtHostName.TextChanged
         'This clears the IP Address so if you accidently change the
         'hostname you will not make a false entry
         Try

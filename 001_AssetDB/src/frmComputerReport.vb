@@ -228,8 +228,8 @@ Public Class frmComputerReport
                             Formx.picDrive.Height = 264
                             Formx.picDrive.Width = 459
                             Formx.DoADrive(Formx.txtComputer.Text, Formx.lvwDisks.Items(Item).Text, CDbl(Formx.lvwDisks.Items(Item).SubItems(2).Text))
-                            Formx.picDrive.Image.Save(System.Environment.GetEnvironmentVariable("TEMP") & "\JaltaTia\" & Formx.txtComputer.Text & _
-                                    Formx.lvwDisks.Items(Item).Text.Substring(0, 1) & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                            Formx.picDrive.Image.Save(System.IO.Path.Combine(System.Environment.GetEnvironmentVariable("TEMP"), "JaltaTia", Formx.txtComputer.Text & _
+                                    Formx.lvwDisks.Items(Item).Text.Substring(0, 1) & ".jpg"), System.Drawing.Imaging.ImageFormat.Jpeg)
                             SB.Append("<td>")
                             SB.Append("<img src=""" & Formx.txtComputer.Text & Formx.lvwDisks.Items(Item).Text.Substring(0, 1) & ".jpg"" alt=""Drive History"" />" & "</td>" & vbCrLf)
                             Formx.picDrive.Height = Height

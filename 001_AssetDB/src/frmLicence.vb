@@ -1057,15 +1057,15 @@ Public Class frmLicence
         Try
             If (e.Column = sortColumn) Then
                 ' Reverse the current sort direction for this column.
-                If (lvwSoftware.Sorting = SortOrder.Ascending) Then
-                    lvwSoftware.Sorting = SortOrder.Descending
+                If (lvwSoftware.Sorting = Windows.Forms.SortOrder.Ascending) Then
+                    lvwSoftware.Sorting = Windows.Forms.SortOrder.Descending
                 Else
-                    lvwSoftware.Sorting = SortOrder.Ascending
+                    lvwSoftware.Sorting = Windows.Forms.SortOrder.Ascending
                 End If
             Else
                 ' Set the column number that is to be sorted; default to ascending.
                 sortColumn = e.Column
-                lvwSoftware.Sorting = SortOrder.Ascending
+                lvwSoftware.Sorting = Windows.Forms.SortOrder.Ascending
             End If
 
             Me.Cursor = Cursors.WaitCursor

@@ -45,10 +45,9 @@ Public Class frmMain
         Catch ex As Exception
         End Try
         GetToolCommands()
+        ' The lists keep the order the SELECT gives until a header is clicked (SortList attaches the sorter).
         lvwComputersSorter = New ListViewColumnSorter
-        lvwComputers.ListViewItemSorter = lvwComputersSorter
         lvwPrintersSorter = New ListViewColumnSorter
-        lvwPrinters.ListViewItemSorter = lvwPrintersSorter
         ' As CSMonitor: MaxSimultaneousScans, 10 when unset.
         MaxScanCount = CInt(Val(GetString("", Microsoft.Win32.RegistryHive.LocalMachine, "Software\Compulsion\AssetDB", "MaxSimultaneousScans", False)))
         If MaxScanCount < 1 Then MaxScanCount = 10
@@ -108,12 +107,13 @@ Public Class frmMain
     End Sub
 
     Private Sub SortList(ByVal LV As ListView, ByVal Sorter As ListViewColumnSorter, ByVal Column As Integer)
-        If Column = Sorter.SortColumn AndAlso Sorter.Order = SortOrder.Ascending Then
-            Sorter.Order = SortOrder.Descending
+        If Column = Sorter.SortColumn AndAlso Sorter.Order = Windows.Forms.SortOrder.Ascending Then
+            Sorter.Order = Windows.Forms.SortOrder.Descending
         Else
             Sorter.SortColumn = Column
-            Sorter.Order = SortOrder.Ascending
+            Sorter.Order = Windows.Forms.SortOrder.Ascending
         End If
+        LV.ListViewItemSorter = Sorter
         LV.Sort()
     End Sub
 
@@ -388,11 +388,12 @@ Public Class frmMain
     End Sub
 
     Private Sub mnuScanSelected_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScanSelected.Click, mnuScanSelectedUser.Click
-        ScanComputers(ComputerNames(lvwComputers.SelectedItems), sender Is mnuScanSelectedUser)
+        ' Started after the click has returned, so the Scan menu (Stop Scanning) opens while a scan waits for a slot.
+        BeginInvoke(New Action(Of List(Of String), Boolean)(AddressOf ScanComputers), ComputerNames(lvwComputers.SelectedItems), sender Is mnuScanSelectedUser)
     End Sub
 
     Private Sub mnuScanAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuScanAll.Click
-        ScanComputers(ComputerNames(lvwComputers.Items), False)
+        BeginInvoke(New Action(Of List(Of String), Boolean)(AddressOf ScanComputers), ComputerNames(lvwComputers.Items), False)
     End Sub
 
     Private Sub mnuStopScan_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStopScan.Click

@@ -564,7 +564,7 @@ Public Class frmSoftwareDeployment
         End Try
     End Sub
 
-    Private Sub lvwSteps_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub lvwSteps_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvwSteps.KeyDown
         If lvwPackages.SelectedItems.Count <> 1 Then Exit Sub
         If e.KeyData = Keys.Up Then 'Up arrow
             If lvwSteps.SelectedItems.Count = 1 Then

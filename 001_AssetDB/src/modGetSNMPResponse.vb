@@ -174,19 +174,19 @@ SkipIt:
         RecvBytes(Position) = 48
         Position += 1
 
-        RecvBytes(Position) = CByte(SNMPRequestPacketLength - 26)
+        RecvBytes(Position) = CByte(SNMPRequestPacketLength - 20 - Community.Length)
         Position += 1
 
         RecvBytes(Position) = 48
         Position += 1
 
-        RecvBytes(Position) = CByte(SNMPRequestPacketLength - 28)
+        RecvBytes(Position) = CByte(SNMPRequestPacketLength - 22 - Community.Length)
         Position += 1
 
         RecvBytes(Position) = 6
         Position += 1
 
-        RecvBytes(Position) = CByte(SNMPRequestPacketLength - 32)
+        RecvBytes(Position) = CByte(SNMPRequestPacketLength - 26 - Community.Length)
         Position += 1
 
         RecvBytes(Position) = 43

@@ -229,11 +229,12 @@ NextOne:        Next
                 SQLSelect = SQLSelect & " WHERE "
             End If
             'selects software in the filter e.g. "Microsoft Office"
-            SQLSelect = SQLSelect & " (Software LIKE '%" & Replace(SoftFilterArray(iii), "'", "''") & "%') OR"
+            SQLSelect = SQLSelect & If(iii = 0, " (", "") & " (Software LIKE '%" & Replace(SoftFilterArray(iii), "'", "''") & "%') OR"
         Next
 
 
-        If Microsoft.VisualBasic.Right(SQLSelect, 3) = " OR" Then SQLSelect = Microsoft.VisualBasic.Left(SQLSelect, Len(SQLSelect) - 3)
+        ' The software names are one bracketed OR list, so a computer filter before it holds for each of them.
+        If Microsoft.VisualBasic.Right(SQLSelect, 3) = " OR" Then SQLSelect = Microsoft.VisualBasic.Left(SQLSelect, Len(SQLSelect) - 3) & ")"
         If Microsoft.VisualBasic.Right(SQLSelect, 4) = "AND " Then SQLSelect = Microsoft.VisualBasic.Left(SQLSelect, Len(SQLSelect) - 4)
 
         SQLSelect = SQLSelect + " ORDER BY ASSAss.Computer"

@@ -30,6 +30,10 @@ Public Class MainWindowTests
         Return Window.lvwComputers.Items.Cast(Of ListViewItem).Select(Function(Item) Item.Text).Where(Function(Name) Name.StartsWith("MAINWIN-")).ToArray
     End Function
 
+    Private Shared Sub ClickHeader(ByVal LV As ListView, ByVal Column As Integer)
+        GetType(ListView).GetMethod("OnColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(LV, {New ColumnClickEventArgs(Column)})
+    End Sub
+
     ' Opening the window finds the database and lists the computers not archived, with their count.
     <Fact>
     Public Sub StartUpListsTheComputersFromTheDatabase()
@@ -59,6 +63,42 @@ Public Class MainWindowTests
         Assert.Equal({"MAINWIN-BRAVO"}, Listed())
     End Sub
 
+    ' 20 computers stay in the SELECT's name order at start; repeated header clicks sort up, then down, here and in
+    ' Reports > Licences.
+    <Fact>
+    Public Sub ListsSortBothWaysOnRepeatedHeaderClicks()
+        For Each i As Integer In {7, 19, 2, 14, 11, 5, 20, 16, 1, 9, 13, 3, 18, 6, 10, 15, 8, 12, 17, 4}
+            SingleCommand("Insert into Asset (Computer, archived) values ('MAINWIN-S" & i.ToString("00") & "', 0)")
+        Next
+        Window.Show()
+        Dim Ascending() As String = Listed().OrderBy(Function(Name) Name, StringComparer.OrdinalIgnoreCase).ToArray
+
+        Assert.Equal(22, Ascending.Length)
+        Assert.Equal(Ascending, Listed())
+        ClickHeader(Window.lvwComputers, 0)
+        Assert.Equal(Ascending, Listed())
+        ClickHeader(Window.lvwComputers, 0)
+        Assert.Equal(Ascending.Reverse, Listed())
+
+        ' The Licences list on a window of its own (frmLicence's Load stops on a message box); Mono sorts shown lists only.
+        Dim Licences As New frmLicence
+        Dim Host As New Form
+        Host.Controls.Add(Licences.lvwSoftware)
+        Host.Show()
+        For Column As Integer = 0 To 9
+            Licences.lvwSoftware.Columns.Add("")
+        Next
+        For Each Name As String In {"Beta", "Alpha", "Gamma"}
+            Licences.lvwSoftware.Items.Add(CStr(Licences.lvwSoftware.Items.Count)).SubItems.Add(Name)
+        Next
+        ClickHeader(Licences.lvwSoftware, 1)
+        Assert.Equal({"Alpha", "Beta", "Gamma"}, Licences.lvwSoftware.Items.Cast(Of ListViewItem).Select(Function(Item) Item.SubItems(1).Text))
+        ClickHeader(Licences.lvwSoftware, 1)
+        Assert.Equal({"Gamma", "Beta", "Alpha"}, Licences.lvwSoftware.Items.Cast(Of ListViewItem).Select(Function(Item) Item.SubItems(1).Text))
+        Host.Dispose()
+        Licences.Dispose()
+    End Sub
+
     ' Selecting an offline computer shows its Asset row, history, software and disks from the database.
     <Fact>
     Public Sub SelectedComputerShowsItsAssetRow()
@@ -78,7 +118,7 @@ Public Class MainWindowTests
         Assert.True(Window.MenuStrip1.Enabled)
     End Sub
 
-    ' The disk list comes from DriveHistory, and choosing a disk draws its history.
+    ' The disk list comes from DriveHistory, choosing a disk draws its history, and the computer report shows the graph.
     <Fact>
     Public Sub DiskAndItsHistoryReachTheGraph()
         SingleCommand("Insert into DriveHistory (DiskComputer, DriveComputer, [Size], [Free], FileSystem, History) values " &
@@ -95,6 +135,14 @@ Public Class MainWindowTests
         Assert.Equal({60000.0, 50000.0, 40000.0}, GraphEntry.Select(Function(Point) Point.Space).ToArray)
         Assert.Equal(New Date(2024, 2, 1).ToOADate, GraphEntry(1).ConvertedDate)
         Assert.NotNull(Window.picDrive.Image)
+
+        Dim Report As New frmComputerReport
+        Report.Show()
+        Report.chkShowDiskDrives.Checked = True
+        Report.cmdContinue.PerformClick()
+        Dim Folder As String = IO.Path.Combine(Environ("TEMP"), "JaltaTia")
+        Assert.Contains("<img src=""MAINWIN-ALPHAC.jpg""", IO.File.ReadAllText(IO.Path.Combine(Folder, "ReportComputer.html")))
+        Assert.True(IO.File.Exists(IO.Path.Combine(Folder, "MAINWIN-ALPHAC.jpg")))
     End Sub
 
     ' Every history entry, the first included, becomes a row of the sheet below the headers.
@@ -185,7 +233,8 @@ Public Class MainWindowTests
         Assert.Equal("", Split(Window.MachineInfoCommandLine("MAINWIN-ALPHA", False, 0), ",")(3))
     End Sub
 
-    ' A scan waits while MaxScanCount scans run, and Stop Scanning ends the wait without starting it.
+    ' A scan waits while MaxScanCount scans run; Scan All returns from its click at once, and Stop Scanning ends the
+    ' wait without starting the scan.
     <Fact>
     Public Sub ScanWaitsForAFreeSlotUntilStopped()
         Window.Show()
@@ -200,12 +249,19 @@ Public Class MainWindowTests
 
         Dim Running As Process = Process.Start("sleep", "30")
         Window.ScanProcesses.Add(Running)
+        Window.txtFilter.Text = "MAINWIN-B"
+        Started = Now
+        Window.mnuScanAll.PerformClick()
+        Assert.True((Now - Started).TotalMilliseconds < 500)
         Dim StopTimer As New Timer With {.Interval = 300, .Enabled = True}
         AddHandler StopTimer.Tick, Sub() Window.mnuStopScan.PerformClick()
-        Window.ScanComputers(New List(Of String) From {"MAINWIN-BRAVO"}, False)
+        Do Until StopScan Or (Now - Started).TotalSeconds > 10
+            Application.DoEvents()
+        Loop
         StopTimer.Dispose()
 
         Assert.True(StopScan)
+        Assert.Equal(1, ComputerCountToScan)
         Assert.Equal(1, Window.Scans.Count)
         Assert.True(Running.WaitForExit(2000))
     End Sub

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Threading.Tasks
 Imports Xunit
 
 ' The software report, the deployment step editor, SNMP decoding and the trace, against the SQL Server stand-in
@@ -11,7 +12,7 @@ Public Class ToolsTests
     End Sub
 
     ' Three computers with one program, two licences; a program hidden from reports is left out; the filter keeps
-    ' only the programs named in it.
+    ' only the programs named in it, on the computers the main window's filter names.
     <Fact>
     Public Sub SoftwareReportCountsInstallsAgainstLicences()
         Dim Temp As String = Environ("TEMP")
@@ -35,6 +36,13 @@ Public Class ToolsTests
         Assert.DoesNotContain("SwRpt Hidden", Report)
         Assert.DoesNotContain("Windows 10", Report)
         Assert.Contains("SWRPT-PC2", File.ReadAllText(Path.Combine(Temp, "CSAssetDB", "ComputerList.html")))
+
+        ' The main window's computer filter holds for each of several software names.
+        Formx.txtFilter.Text = "SWRPT-PC2"
+        ReportSoftware("SwRpt Hidden;SwRpt Editor")
+        Dim Computers As String = File.ReadAllText(Path.Combine(Temp, "CSAssetDB", "ComputerList.html"))
+        Assert.Contains("SWRPT-PC2", Computers)
+        Assert.DoesNotContain("SWRPT-PC1", Computers)
     End Sub
 
     ' A step saved by the step editor is read back by the deployment window's loader.
@@ -63,6 +71,31 @@ Public Class ToolsTests
         Deployment.Close()
     End Sub
 
+    ' Up arrow moves the selected step of a package up; in Add Host (Ping Monitor) a new name clears the address.
+    <Fact>
+    Public Sub StepKeysAndHostNameHandlersAreJoined()
+        Dim Package As String = "Arrow key package"
+        SingleCommand("Delete from SoftwareDeployment where PackageName = '" & Package & "'")
+        SingleCommand("Insert into SoftwareDeployment (PackageName, StepOrder, StepType) Values ('" & Package & "', 1, 'Copy File')")
+        SingleCommand("Insert into SoftwareDeployment (PackageName, StepOrder, StepType) Values ('" & Package & "', 2, 'Run Program (Local)')")
+        Dim Deployment As New frmSoftwareDeployment
+        Deployment.Show()
+        Deployment.lvwPackages.FindItemWithText(Package).Selected = True
+        Deployment.lvwSteps.Items(1).Selected = True
+
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Deployment.lvwSteps, {New KeyEventArgs(Keys.Up)})
+
+        Assert.Equal("Run Program (Local)", GetSQLField("Select StepType from SoftwareDeployment where PackageName = '" & Package & "' and StepOrder = 1"))
+        Assert.Equal("Run Program (Local)", Deployment.lvwSteps.Items(0).SubItems(1).Text)
+        Deployment.Close()
+
+        Dim AddHost As New frmAddHost
+        AddHost.txtIPAddress.Text = "127.0.0.1"
+        AddHost.txtHostName.Text = "pc02"
+        Assert.Equal("", AddHost.txtIPAddress.Text)
+        AddHost.Dispose()
+    End Sub
+
     ' A GetResponse for sysName.0 ("myhost"), as a reply datagram lands in the receive buffer.
     <Fact>
     Public Sub SnmpReplyIsDecoded()
@@ -75,6 +108,30 @@ Public Class ToolsTests
         Assert.Equal("1.3.6.1.2.1.1.5.0", Result.ReturnOID)
         Assert.Equal("Octet String", Result.ReturnType)
         Assert.Equal("myhost", Result.ReturnValue)
+    End Sub
+
+    ' Debian's snmpd on 127.0.0.5 answers a request whose community is 8 characters long.
+    <Fact>
+    Public Sub SnmpAgentAnswersACommunityOfEightCharacters()
+        Dim Conf As String = Path.Combine(Environ("TEMP"), "snmpd-v3secret.conf")
+        File.WriteAllText(Conf, "rocommunity v3secret default" & vbLf & "sysContact admin@example.test" & vbLf & "sysLocation Lab 1" & vbLf)
+        Using Agent As Process = Process.Start("/usr/sbin/snmpd", "-f -Lf /dev/null -C -c " & Conf & " udp:127.0.0.5:161")
+            Try
+                Dim Contact As String = ""
+                Dim Until As Date = Now.AddSeconds(10)
+                Do While Contact = "" And Now < Until
+                    ' A request the agent drops is waited on for good, so each try runs on a thread of its own.
+                    Dim Ask As Task(Of String) = Task.Run(Function() GetSNMPContact("127.0.0.5", "v3secret"))
+                    If Not Ask.Wait(3000) Then Exit Do
+                    Contact = Ask.Result
+                Loop
+
+                Assert.Equal("admin@example.test", Contact)
+                Assert.Equal("Lab 1", GetSNMPLocation("127.0.0.5", "v3secret"))
+            Finally
+                Agent.Kill()
+            End Try
+        End Using
     End Sub
 
     ' This machine's loopback answers the first hop, which ends the trace with one row.
