@@ -136,11 +136,6 @@ CREATE TABLE LicenceCodes (
     CONSTRAINT PK_LicenceCodes PRIMARY KEY (LicenceCode)
 );
 
-CREATE TABLE Licences (
-    SoftwareName nvarchar(255) NULL,
-    LicenceCount int NULL
-);
-
 CREATE TABLE NetworkAdapters (
     Computer nvarchar(100) NULL,
     Description nvarchar(255) NULL,
@@ -237,6 +232,11 @@ CREATE TABLE xSoftware (
     Software nvarchar(255) NULL,
     MSICode nvarchar(100) NULL
 );
+GO
+
+-- The licence counts recorded in Reports > Licences, as the software report reads them (column 1 is the count).
+CREATE VIEW Licences AS
+SELECT SoftwareName, LicenceCount FROM SoftwareList;
 GO
 
 -- Called without EXEC as: sp_insertsoftware 'name', 'version', '0', 'computer', 'location', 'product id',

@@ -501,13 +501,25 @@ Public Class frmMain
         txtSNMP.Text = txtSNMP.Text & "HTTP : " & GetHTTPDescription(lblIPAddress.Text) & vbCrLf
     End Sub
 
-    ''' <summary>Records a device by address: SNMP when a community answers, else as a web device.</summary>
+    ''' <summary>
+    ''' Records a device by address within the licensed computer count, as MachineInfo's discovery: SNMP when a
+    ''' community answers with a name, else a web device when its page has a title.
+    ''' </summary>
     Private Sub mnuAddDevice_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAddDevice.Click
         Dim Scan As xScanDetails
         Scan.IPAddress = InputBox("IP address of the device")
         If Scan.IPAddress = "" Then Exit Sub
+        Dim LicenceCheck As New AssetDBDLL.AssetDBDLL
+        If LicenceCheck.BelowComputerCount(Scan.IPAddress) = False Then
+            ReportProgress("Computer count is NOT within licence limit. Computer : " & Scan.IPAddress, Color.Red)
+            Exit Sub
+        End If
         Scan = CheckForSNMP(Scan.IPAddress, Scan)
-        If Scan.OperatingSystem <> "SNMP Discovery" Then UpdateHTTPDetails(Scan.IPAddress, Scan)
+        ' CheckForSNMP leaves the name empty when no community recorded the device.
+        If Scan.Computer = "" Then
+            Scan.Model = GetHTTPDescription(Scan.IPAddress)
+            If Scan.Model <> "" Then UpdateHTTPDetails(Scan.IPAddress, Scan)
+        End If
         ListComputers()
     End Sub
 

@@ -864,7 +864,7 @@ Nextone2:
     Private Function GetLicenceCount(ByVal Program As String) As String
         On Error Resume Next
         'queries the database to tell the user about licence counts
-        SQLSelect = "SELECT SoftwareName, LicenceCount From SoftwareList WHERE (SoftwareName = '" & DoubleQuoteIt(Program) & "')"
+        SQLSelect = "SELECT *, SoftwareName From Licences WHERE (SoftwareName = '" & DoubleQuoteIt(Program) & "')"
         RSTAsset()
         If myDataReader.IsClosed = False Then
             If myDataReader.HasRows = True Then

@@ -224,6 +224,26 @@ Public Class MainWindowTests
         End Try
     End Sub
 
+    ' Add SNMP / Web Device takes the address, then stops at the licence check (every key is refused) and says why.
+    <Fact>
+    Public Sub AddDeviceStopsAtTheLicenceCheck()
+        Window.Show()
+        Dim Assets As String = GetSQLField("Select count(*) from Asset")
+        Dim Answer As New Timer With {.Interval = 300, .Enabled = True}
+        AddHandler Answer.Tick, Sub()
+                                    ' The input box: its text box takes the address, then OK.
+                                    Dim Box As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(F) F.AcceptButton IsNot Nothing)
+                                    If Box Is Nothing Then Exit Sub
+                                    Box.Controls.OfType(Of TextBox).Single.Text = "127.0.0.1"
+                                    Box.AcceptButton.PerformClick()
+                                End Sub
+        Window.mnuAddDevice.PerformClick()
+        Answer.Dispose()
+
+        Assert.Equal("Computer count is NOT within licence limit. Computer : 127.0.0.1", Window.ToolStripStatusLabel1.Text)
+        Assert.Equal(Assets, GetSQLField("Select count(*) from Asset"))
+    End Sub
+
     ' "hwnd,computer,ConnectString,-u|,number", as MachineInfo splits it on commas.
     <Fact>
     Public Sub MachineInfoCommandLine()
