@@ -398,6 +398,8 @@ Public Class frmMain
 
     Private Sub mnuStopScan_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStopScan.Click
         StopScan = True
+        ' ForceMIStop throws when a MachineInfo process ends while it is listed; the scans started here still end.
+        On Error Resume Next
         ForceMIStop()
         For Each P As Process In ScanProcesses
             If Not P.HasExited Then P.Kill()
