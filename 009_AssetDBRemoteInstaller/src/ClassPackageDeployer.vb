@@ -55,11 +55,7 @@ Public Class ClassPackageDeployer
             CheckComputerName(Computer, IPAddress)
             If xPackage.Methods Is Nothing Then Throw New Exception("Package has no steps")
 
-            Dim StepOrders(UBound(xPackage.Methods)) As Integer
-            For i As Integer = 0 To UBound(StepOrders)
-                StepOrders(i) = xPackage.Methods(i).StepOrder
-            Next
-            Array.Sort(StepOrders, xPackage.Methods)
+            ' The package's reader lists the steps by StepOrder.
             For Each ThisStep As Method In xPackage.Methods
                 If RunMethod(ThisStep) = False Then Exit Sub
             Next
