@@ -59,7 +59,8 @@ Public Class FileFinderTests
 
         Dim Book As String = ReportName(Root, ".xls")
         Dim Until As Date = Now.AddSeconds(10)
-        While Not File.Exists(Book) AndAlso Now < Until
+        ' The workbook is written after "Complete" is shown; wait until its last line is there.
+        While Not (File.Exists(Book) AndAlso File.ReadAllText(Book).Contains("</html>")) AndAlso Now < Until
             Application.DoEvents()
         End While
         Dim Rows As String() = File.ReadAllLines(Book).Where(Function(l) l.StartsWith("<tr>")).ToArray
