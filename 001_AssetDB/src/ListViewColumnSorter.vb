@@ -133,8 +133,8 @@ Public Class ClassListViewSorting
             Dim itemx As ListViewItem = CType(x, ListViewItem)
             Dim itemy As ListViewItem = CType(y, ListViewItem)
             ' Text is the first column. CInt rounds decimal text, for example "2.5" becomes 2
-            ' and "3.5" becomes 4. Text that is not numeric throws, and the Catch makes
-            ' Compare return 0.
+            ' and "3.5" becomes 4. Text that is not numeric throws, and the Catch then
+            ' compares the two texts as strings.
             Dim xx As Integer = CInt(itemx.Text)
             Dim yy As Integer = CInt(itemy.Text)
 
@@ -146,6 +146,7 @@ Public Class ClassListViewSorting
                 Return 1
             End If
         Catch ex As Exception
+            Return String.Compare(CType(x, ListViewItem).Text, CType(y, ListViewItem).Text)
         End Try
     End Function
 
