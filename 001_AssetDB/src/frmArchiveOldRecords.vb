@@ -38,6 +38,7 @@ Public Class frmArchiveOldRecords
                 Loop
             End With
         End If
+        If Not Reader Is Nothing Then Reader.Close()
         Me.Cursor = Cursors.Default
         lvwOldComputers.EndUpdate()
         lvwOldComputers.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
@@ -72,6 +73,8 @@ Public Class frmArchiveOldRecords
         Me.Cursor = Cursors.WaitCursor
 
         Dim intCounter As Integer
+        Dim intRow As Integer = 0
+        Dim strError As String
         Dim lviItem As ListViewItem
         ' Only this exact button text deletes; any other text, such as the designer's "&Archive
         ' Computers", archives.
@@ -79,11 +82,16 @@ Public Class frmArchiveOldRecords
             Case "Delete Old Records"
                 For intCounter = 0 To lvwOldComputers.Items.Count - 1
                     Application.DoEvents()
-                    If lvwOldComputers.Items(0).ForeColor = Drawing.Color.Red Then
+                    strError = ""
+                    If lvwOldComputers.Items(intRow).ForeColor = Drawing.Color.Red Then
                     Else
-                        DeletePC(lvwOldComputers.Items(0).Text)
+                        strError = DeletePC(lvwOldComputers.Items(intRow).Text)
                     End If
-                    lvwOldComputers.Items.Remove(lvwOldComputers.Items(0))
+                    If strError <> "" Then
+                        intRow += 1
+                    Else
+                        lvwOldComputers.Items.Remove(lvwOldComputers.Items(intRow))
+                    End If
                 Next
             Case Else
                 For Each lviItem In lvwOldComputers.Items

@@ -2149,11 +2149,11 @@ DoneLookup:
 
     ''' <summary>
     ''' Each delete runs on its own with Resume Next, so a failing table does not stop the rest.
-    ''' Nothing rolls back earlier deletes.
+    ''' Nothing rolls back earlier deletes. Returns the Asset delete's error text, "" when it succeeded.
     ''' </summary>
-    Public Sub DeletePC(ByVal Computer As String)
+    Public Function DeletePC(ByVal Computer As String) As String
         On Error Resume Next
-        SingleCommand("Delete from Asset where computer ='" & DoubleQuoteIt(Computer) & "'")
+        DeletePC = SingleCommand("Delete from Asset where computer ='" & DoubleQuoteIt(Computer) & "'")
         SingleCommand("DELETE FROM DriveHistory WHERE (DriveComputer = '" & DoubleQuoteIt(Computer) & "')")
         SingleCommand("DELETE from NetworkAdapters where Computer = '" & DoubleQuoteIt(Computer) & "'")
         SingleCommand("Delete from NewServices where computer ='" & DoubleQuoteIt(Computer) & "'")
@@ -2163,7 +2163,7 @@ DoneLookup:
         SingleCommand("Delete from CheckForAdditionalFileResults where Computer = '" & DoubleQuoteIt(Computer) & "'")
         SingleCommand("Delete from InstallHistory where Computer = '" & DoubleQuoteIt(Computer) & "'")
         SingleCommand("Delete from ComputerSoftware where Computer ='" & DoubleQuoteIt(Computer) & "'")
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Removes rows in the listed tables whose computer has no row in Asset. Each table has its own
