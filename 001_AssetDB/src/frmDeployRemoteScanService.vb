@@ -86,6 +86,7 @@ Public Class frmDeployRemoteScanService
                 ' limit, e.g. limit 3 with 3 running gives 3 > 2, so it waits. DoEvents lets
                 ' installer messages free slots and lets Stop clicks through.
                 While Int(Label1.Text) > TrackBar1.Value - 1
+                    If KillRemoteScanServiceDeployment Then Exit Sub
                     Application.DoEvents()
                     Thread.Sleep(50)
                 End While
@@ -121,6 +122,9 @@ Public Class frmDeployRemoteScanService
             PIDArray.Add(System.Diagnostics.Process.Start(OpenInfo))
 
         Catch ex As Exception
+            Interlocked.Decrement(modPublicVariables.RemoteScanServiceThreadCount)
+            Label1.Text = Val(Label1.Text) - 1
+            UpdateTreeNode(Computer, ex.Message, Color.LightSalmon)
         End Try
 
     End Sub
