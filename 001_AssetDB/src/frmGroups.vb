@@ -90,17 +90,17 @@ Public Class frmGroups
         Dim Group As Object
         Dim member As Object
         Dim MyGroups As ListViewItem
-        Dim DirectoryEntry As System.DirectoryServices.DirectoryEntry
+        Dim DirectoryEntry As System.DirectoryServices.DirectoryEntry = Nothing
 
         LVW.Items.Clear()
 
+        LVW.BeginUpdate()
         Try
             ToolStripStatusLabel1.Text = "Retrieving groups from Active Directory."
             ' The WinNT provider lists the domain's groups by name. Each one is then looked up
             ' over LDAP to get its distinguished name, one query per group.
             GroupCollection = GetObject("WinNT://" + Domain)
             GroupCollection.Filter = New Object() {"Group"}
-            LVW.BeginUpdate()
             'Read all the Groups in the Domain
             For Each Group In GroupCollection
                 ' Keeps the window responsive and lets the dots in the status text cycle while the
@@ -124,7 +124,6 @@ Public Class frmGroups
             ' A width of 0 hides the distinguished name, but the ItemChecked handler and the
             ' membership match still read it.
             LVW.Columns(1).Width = 0
-            LVW.EndUpdate()
 
             ' UserName now holds the user's distinguished name, or "" if no account matched.
             UserName = GetUsersDistinguishedName(Domain, UserName)
@@ -148,6 +147,8 @@ Public Class frmGroups
             ToolStripStatusLabel1.Text = Err.Description
             ToolStripStatusLabel1.ForeColor = Color.Red
         Finally
+            LVW.EndUpdate()
+            If Not DirectoryEntry Is Nothing Then DirectoryEntry.Dispose()
             ' A red status marks an error, so its message is kept instead of being overwritten
             ' with Ready.
             If ToolStripStatusLabel1.ForeColor <> Color.Red Then
@@ -246,10 +247,16 @@ ExitFunction:
         ' Ticks set during loading must not change membership.
         If InitGroups = True Then Exit Sub
 
+        ToolStripStatusLabel1.ForeColor = Color.Green
         If e.Item.Checked = True Then
             AddMemberToGroup(e.Item.SubItems(1).Text, lblLDAPUser.Text)
         Else
             RemoveMemberFromGroup(e.Item.SubItems(1).Text, lblLDAPUser.Text)
+        End If
+        If ToolStripStatusLabel1.ForeColor = Color.Red Then
+            InitGroups = True
+            e.Item.Checked = Not e.Item.Checked
+            InitGroups = False
         End If
 
     End Sub
