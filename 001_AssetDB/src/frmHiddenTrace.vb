@@ -20,6 +20,7 @@ Public Class frmHiddenTrace
 
         If TraceComplete Then
             Timer1.Enabled = False
+            Exit Sub
         End If
 
         ' The row is still added on the tick that stops the timer.
