@@ -18,8 +18,10 @@ Public Class frmMemoryConfig
         moc = New ManagementClass("\\" & strComputer & "\root\cimv2:Win32_PhysicalMemory")
         ' Set to Nothing so the Finally block can tell whether any instance was returned.
         mo = Nothing
+        Dim moInstances As ManagementObjectCollection = Nothing
         Try
-            For Each mo In moc.GetInstances
+            moInstances = moc.GetInstances
+            For Each mo In moInstances
                 ListBox1.Items.Add(mo("Tag"))
                 ' Capacity is reported in bytes, so two divisions give MB, e.g. 4294967296 / 1024
                 ' / 1024 = 4096.
@@ -32,11 +34,13 @@ Public Class frmMemoryConfig
                 ListBox1.Items.Add("-----------------------------------------")
                 ListBox1.Items.Add("")
                 Application.DoEvents()
+                mo.Dispose()
             Next
         Catch ex As Exception
             ' The error is listed rather than rethrown so the array query below still runs.
             ListBox1.Items.Add(Err.Description)
         Finally
+            If Not moInstances Is Nothing Then moInstances.Dispose()
             If Not mo Is Nothing Then mo.Dispose()
             If Not moc Is Nothing Then moc.Dispose()
             mo = Nothing
