@@ -133,7 +133,7 @@ Public Class frmPingGraph
             ' never reach the top and a run of 0 ms replies still gives a non-zero scale. Replies
             ' of 3, 7 and 12 ms give 13.
             If pingGraphResults <> 9999 Then
-                If PingGraph.Item(k) > PingGraphMax Then
+                If PingGraph.Item(k) >= PingGraphMax Then
                     PingGraphMax = Int(PingGraph.Item(k)) + 1
                 End If
             End If
@@ -212,7 +212,11 @@ Public Class frmPingGraph
             txtFont_big.Dispose()
         End If
 
+        Dim oldImage As Image = piccy.Image
         piccy.Image = img
+        If Not oldImage Is Nothing Then
+            oldImage.Dispose()
+        End If
 
         If Not g Is Nothing Then
             g.Dispose()
@@ -229,7 +233,7 @@ Public Class frmPingGraph
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
 
         'Remove excess results from graph
-        While PingGraph.Count >= PictureBox1.Width
+        While PingGraph.Count > 0 AndAlso PingGraph.Count >= PictureBox1.Width
             PingGraph.Remove(PingGraph.Item(0))
         End While
 
@@ -237,6 +241,7 @@ Public Class frmPingGraph
         ' Send is synchronous and runs on the UI thread, so the window does not respond until a
         ' reply or timeout arrives.
         Dim reply As System.Net.NetworkInformation.PingReply = pingSender.Send(PingHostName)
+        pingSender.Dispose()
 
         Select Case reply.Status
 
