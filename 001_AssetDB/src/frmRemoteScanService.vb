@@ -1,6 +1,6 @@
 Public Class frmRemoteScanService
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        ' A failing statement is skipped, so the form still closes if a save fails.
+        ' A failing statement is skipped, but a failed credential save is reported and keeps the form open.
         On Error Resume Next
         If txtUserName.Text = "" Then
             MsgBox("Username cannot be blank")
@@ -14,8 +14,12 @@ Public Class frmRemoteScanService
         SingleCommand("Delete from [Parameters] where xsetting ='RemoteScanningUsername'")
         SingleCommand("Delete from [Parameters] where xsetting ='RemoteScanningPassword'")
         ' Doubled single quotes keep the text inside the SQL literal.
-        SingleCommand("Insert into [Parameters] (xsetting, value) VALUES ('RemoteScanningUsername','" & txtUserName.Text.Replace("'", "''") & "')")
-        SingleCommand("Insert into [Parameters] (xsetting, value) VALUES ('RemoteScanningPassword','" & EncryptPassword(txtPassword.Text).Replace("'", "''") & "')")
+        Dim strError As String = SingleCommand("Insert into [Parameters] (xsetting, value) VALUES ('RemoteScanningUsername','" & txtUserName.Text.Replace("'", "''") & "')")
+        strError &= SingleCommand("Insert into [Parameters] (xsetting, value) VALUES ('RemoteScanningPassword','" & EncryptPassword(txtPassword.Text).Replace("'", "''") & "')")
+        If strError <> "" Then
+            MsgBox("The remote scanning credentials could not be saved: " & strError)
+            Exit Sub
+        End If
         ' Makes sure a row exists for the update below to change.
         SingleCommand("insert into [parameters] (xsetting) values ('EnableRemoteScanning')")
         ' Stores "True" or "False", which CBool reads back on load.
