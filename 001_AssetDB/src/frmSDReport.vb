@@ -20,6 +20,7 @@ Public Class frmSDReport
                 Do While dr.Read
                     cmbComputer.Items.Add(SafeDataItem(dr, "Computer"))
                 Loop
+                dr.Close()
             End If
 
             cmbPackage.Items.Clear()
@@ -188,6 +189,7 @@ Public Class frmSDReport
                 End If
 
             Loop
+            dr.Close()
         End If
         Me.Cursor = Cursors.Default
 
