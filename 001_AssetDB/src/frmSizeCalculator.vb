@@ -74,7 +74,7 @@ Public Class frmSizeCalculator
     Private Sub txtBytes_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtBytes.KeyUp
         On Error Resume Next
 
-        txtkb.Text = Format(Val(txtBytes.Text / 1024), "0.00000")
+        txtkb.Text = Format(Val(txtBytes.Text / 1024), "0.000000")
         txtmb.Text = Format(Val(txtBytes.Text / 1024 / 1024), "0.000000")
         txtgb.Text = Format(Val(txtBytes.Text / 1024 / 1024 / 1024), "0.000000")
         txttb.Text = Format(Val(txtBytes.Text / 1024 / 1024 / 1024 / 1024), "0.000000")
