@@ -113,13 +113,13 @@ Public Class frmSoftwareDeployment
                 Case "Set Registry Key"
                     NewItem = lvwSteps.Items.Add(MD.StepOrder)
                     NewItem.SubItems.Add("Set Registry Key")
-                    NewItem.SubItems.Add(MD.RegistryHive & "\\" & MD.RegistrySubKey & "\" & MD.RegistryItem)
+                    NewItem.SubItems.Add(MD.RegistryHive & "\" & MD.RegistrySubKey & "\" & MD.RegistryItem)
                     NewItem.SubItems.Add(MD.RegistryValue & " (" & MD.RegistryValueTye & ")")
 
                 Case "Delete Registry Subkey Tree"
                     NewItem = lvwSteps.Items.Add(MD.StepOrder)
                     NewItem.SubItems.Add("Delete Registry Subkey Tree")
-                    NewItem.SubItems.Add(MD.RegistryHive & "\\" & MD.RegistrySubKey)
+                    NewItem.SubItems.Add(MD.RegistryHive & "\" & MD.RegistrySubKey)
 
                 Case "Stop Remote Running Program"
                     NewItem = lvwSteps.Items.Add(MD.StepOrder)
@@ -296,12 +296,12 @@ Public Class frmSoftwareDeployment
 
             UserDistinguishedname = GetUsersDistinguishedName((Environ("userdomain")).ToString, (Environ("username")))
 
-            Dim tmpdirectoryEntry As DirectoryEntry
-            tmpdirectoryEntry = New DirectoryEntry("LDAP://" & UserDistinguishedname)
-            For Each Group In tmpdirectoryEntry.Properties("memberOf")
-                If ListOfGroups Is Nothing Then ReDim ListOfGroups(0) Else ReDim Preserve ListOfGroups(ListOfGroups.Length)
-                ListOfGroups(ListOfGroups.Length - 1) = Group
-            Next
+            Using tmpdirectoryEntry As New DirectoryEntry("LDAP://" & UserDistinguishedname)
+                For Each Group In tmpdirectoryEntry.Properties("memberOf")
+                    If ListOfGroups Is Nothing Then ReDim ListOfGroups(0) Else ReDim Preserve ListOfGroups(ListOfGroups.Length)
+                    ListOfGroups(ListOfGroups.Length - 1) = Group
+                Next
+            End Using
             ValRet = ListOfGroups
         Catch ex As Exception
         End Try
@@ -626,6 +626,7 @@ Public Class frmSoftwareDeployment
         Try
             Dim proc As Process
             proc = Process.Start(PSI)
+            If proc IsNot Nothing Then proc.Dispose()
             Return "Success"
         Catch ex As Exception
             Return ex.Message
@@ -684,6 +685,13 @@ Public Class frmSoftwareDeployment
             If txtAddRemoveProgramsName.Text.Length = 0 Then
                 MsgBox("An 'Add/Remove Program' name needs to be specified for the package first.")
             Else
+                If Not CheckUserPermissions() Then
+                    Using Conn As New SqlClient.SqlConnection(ConnectString), Cmd As New SqlClient.SqlCommand("SELECT InstallSQL FROM SoftwareDeployment WHERE PackageName = @PackageName AND InstallSQL IS NOT NULL", Conn)
+                        Cmd.Parameters.AddWithValue("@PackageName", lvwPackages.SelectedItems(0).Text)
+                        Conn.Open()
+                        txtComputerSelection.Text = "" & Cmd.ExecuteScalar()
+                    End Using
+                End If
                 If txtComputerSelection.Text.Length = 0 Then
                     txtComputerSelection.Text = "SELECT Computer FROM Asset WHERE (NOT (OS = 'SNMP Discovery'))"
                 End If
@@ -787,8 +795,19 @@ Public Class frmSoftwareDeployment
         Try
             Dim NewName As String = InputBox("Please enter the new name", "Rename Package", lvwPackages.SelectedItems(0).Text)
             If NewName.Length > 0 Then
-                SingleCommand("Update SoftwareDeployment Set PackageName = '" & DoubleQuoteIt(NewName) & "' Where PackageName ='" & DoubleQuoteIt(lvwPackages.SelectedItems(0).Text) & "'")
-                lvwPackages.SelectedItems(0).Text = NewName
+                Dim Taken As Boolean
+                Using Conn As New SqlClient.SqlConnection(ConnectString), Cmd As New SqlClient.SqlCommand("SELECT COUNT(PackageName) FROM SoftwareDeployment WHERE PackageName = @NewName AND PackageName <> @PackageName", Conn)
+                    Cmd.Parameters.AddWithValue("@NewName", NewName)
+                    Cmd.Parameters.AddWithValue("@PackageName", lvwPackages.SelectedItems(0).Text)
+                    Conn.Open()
+                    Taken = Cmd.ExecuteScalar() > 0
+                End Using
+                If Taken Then
+                    MsgBox("Package " & NewName & " already exists")
+                Else
+                    SingleCommand("Update SoftwareDeployment Set PackageName = '" & DoubleQuoteIt(NewName) & "' Where PackageName ='" & DoubleQuoteIt(lvwPackages.SelectedItems(0).Text) & "'")
+                    lvwPackages.SelectedItems(0).Text = NewName
+                End If
             End If
         Catch ex As Exception
         End Try
