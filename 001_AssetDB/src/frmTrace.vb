@@ -78,6 +78,7 @@ Public Class frmTrace
         If TraceComplete = True Then
             Button1.Text = "&Start"
             Timer1.Enabled = False 'Stop the timer
+            Exit Sub
         End If
 
         ' Stops ticking once 127 hop rows exist.
@@ -85,6 +86,7 @@ Public Class frmTrace
             Button1.Text = "&Start"
             Timer1.Enabled = False
             Resized = True
+            Exit Sub
         End If
 
         lvwTrace.Items.Add(CStr(lvwTrace.Items.Count + 1))
@@ -98,9 +100,10 @@ Public Class frmTrace
 
     End Sub
 
-    Private Sub lvwTrace_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvwTrace.SelectedIndexChanged
+    Private Sub lvwTrace_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvwTrace.DoubleClick
         If lvwTrace.Items.Count = 0 Then Exit Sub
         If lvwTrace.SelectedItems.Count <> 1 Then Exit Sub
+        If lvwTrace.SelectedItems(0).SubItems(1).Text = "" Then Exit Sub
 
         'Open a telnet session to the selected hop
         Try
