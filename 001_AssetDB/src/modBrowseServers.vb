@@ -31,6 +31,7 @@ Module modBrowseServers
 
     Public Sub ListServers(ByVal Domain As String, ByVal Listbox As ListBox, ByVal Status As ToolStripStatusLabel)
         Dim Buffer As Int32
+        Dim BufferStart As Int32
         Dim Server As Computer_info_101
         Dim EntriesRead As Int32, res As Int32
         Dim i As Int32, TotalEntries As Int32
@@ -51,6 +52,7 @@ Module modBrowseServers
             ' A Servername of 0 passes a null pointer, so the local machine runs the enumeration.
             ' Buffer receives the address of an array that the API allocates.
             res = NetServerEnum(0, level, Buffer, PrefMaxLen, EntriesRead, TotalEntries, SV_TYPE_ALL, Domain, [Resume])
+            BufferStart = Buffer
             If res <> 0 Then
                 Status.ForeColor = Color.Red
                 Select Case res
@@ -79,6 +81,7 @@ Module modBrowseServers
         Catch ex As Exception
 
         End Try
+        NetApiBufferFree(BufferStart)
         ' Reached after success and after a swallowed exception. A nonzero result exits earlier
         ' and leaves its red message showing.
         Status.Text = "Ready"
