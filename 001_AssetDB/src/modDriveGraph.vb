@@ -139,6 +139,7 @@ Module modDriveGraph
             If GraphEntry(i).Space < MinSpace Then MinSpace = GraphEntry(i).Space
         Next
         If GraphEntry(UBound(GraphEntry)).Space < MinSpace Then MinSpace = GraphEntry(UBound(GraphEntry)).Space
+        If MinSpace = MaxSpace Then MinSpace = 0
         ' The absolute scale tops out at the larger of the drive size and the largest sample, so
         ' the curve stays inside the frame.
         If MaxSpace > Size Then Size = MaxSpace
@@ -315,6 +316,7 @@ Module modDriveGraph
         Piccy.Image = img
         g.Dispose()
         fnt.Dispose()
+        mxImage.Dispose()
 
     End Sub
 
@@ -329,6 +331,7 @@ Module modDriveGraph
         If piccy.Height < 1 Then Exit Sub
         If piccy.Width < 1 Then Exit Sub
         Formx.Cursor = Cursors.WaitCursor
+        Dim oldImg As Image = piccy.Image
         Dim bm As New Bitmap(piccy.Width, piccy.Height)
         img = bm
 
@@ -346,6 +349,7 @@ Module modDriveGraph
         DrawNormalText("Drive " & Drive & " on " & Computer, piccy, img, 0, 0)
         DrawNormalText("Absolute", piccy, img, 20, 40)
         DrawBackground(piccy, img, Size)
+        If Not oldImg Is Nothing AndAlso Not oldImg Is piccy.Image Then oldImg.Dispose()
         piccy.Visible = True
         Formx.Cursor = Cursors.Default
 
