@@ -138,9 +138,9 @@ Module modDriveHistory
             Else
                 'Add to strNewParmList
                 PreviousDate = NewDate
+                ReDim Preserve strNewParmList(ArrayPointer)
                 strNewParmList(ArrayPointer) = tempArrayBuffer
                 ArrayPointer = ArrayPointer + 1
-                ReDim Preserve strNewParmList(ArrayPointer)
             End If
 
         Next

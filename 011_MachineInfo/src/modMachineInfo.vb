@@ -1412,9 +1412,9 @@ Module modMachineInfo
             If theDate = PreviousDate Then
             Else
                 PreviousDate = theDate
+                ReDim Preserve Outy(Count)
                 Outy(Count) = temp
                 Count += 1
-                ReDim Preserve Outy(Count)
             End If
         Next
         RemoveDuplicateDriveDateEntries = Outy

@@ -90,6 +90,7 @@ Public Class ScanTests
         Dim History As String = Field("Select History from DriveHistory where DiskComputer='MIDRIVE~C'")
         Assert.StartsWith("2020/01/01,500^", History)
         Assert.EndsWith(Format(Now, "yyyy/MM/dd") & ",400", History)
+        Assert.DoesNotContain("^^", History)
     End Sub
 
     ' Each field is cut to its column's length; a long second processor stays in Processor2.
