@@ -25,11 +25,19 @@ Module modLoggedOnUser
                 Dim proc As Process
                 Dim procs() As Process = Process.GetProcessesByName("explorer")
                 For Each proc In procs
-                    b = OpenProcessToken(proc.Handle, TokenAccessLevels.MaximumAllowed, _processhandle)
-                    mWindowsIdentity = New WindowsIdentity(_processhandle)
-                    GetLoggedOnUser = mWindowsIdentity.Name
-                    ' Exit Function still runs the Finally below, so the token handle is closed.
-                    Exit Function
+                    Try
+                        b = OpenProcessToken(proc.Handle, TokenAccessLevels.MaximumAllowed, _processhandle)
+                        mWindowsIdentity = New WindowsIdentity(_processhandle)
+                        GetLoggedOnUser = mWindowsIdentity.Name
+                        mWindowsIdentity.Dispose()
+                        ' Exit Function still runs the Finally below, so the token handle is closed.
+                        Exit Function
+                    Catch ex As Exception
+                        If Not _processhandle = IntPtr.Zero Then
+                            b = CloseHandle(_processhandle)
+                            _processhandle = IntPtr.Zero
+                        End If
+                    End Try
                 Next
 
             Catch ex As Exception
