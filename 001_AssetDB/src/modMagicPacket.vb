@@ -38,6 +38,7 @@ Module modMagicPacket
 
         Port = 6300
         Client.Send(SendBytes, SendBytes.Length, Target, Port)
+        Client.Close()
 
     End Sub
 
