@@ -147,7 +147,11 @@ Module modNetworkMonitor
         If Not f Is Nothing Then f.Dispose()
         If Not bf Is Nothing Then bf.Dispose()
 
+        Dim oldImg As System.Drawing.Image = piccy.Image
+
         piccy.Image = img
+
+        If Not oldImg Is Nothing AndAlso Not oldImg Is img Then oldImg.Dispose()
 
         If Not a Is Nothing Then a.Dispose()
         If Not sh Is Nothing Then sh.Dispose()
@@ -176,11 +180,15 @@ Module modNetworkMonitor
             NetworkSpeedCounter.InstanceName = xInterface
             NetworkSpeedCounter.MachineName = Computer
 
-            NetworkSpeed = NetworkSpeedCounter.NextValue / 8
-
-            NetworkSpeedCounter.Close()
+            Try
+                NetworkSpeed = NetworkSpeedCounter.NextValue / 8
+            Finally
+                NetworkSpeedCounter.Close()
+            End Try
 
             GetNetworkSpeed = NetworkSpeed
+
+            Formx.Cursor = Cursors.Default
 
             Exit Function
 
