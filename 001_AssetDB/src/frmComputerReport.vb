@@ -77,7 +77,7 @@ Public Class frmComputerReport
             Dim SB As StringBuilder = New StringBuilder
 
             SB.Append("<!DOCTYPE html PUBLIC ""-//W3C//DTD XHTML 1.0 Transitional//EN"" ""http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd""><html lang=""en-US"" xml:lang=""en-US"" xmlns=""http://www.w3.org/1999/xhtml"">" & vbCrLf)
-            SB.Append("<head><title>AssetDB Computer Report</title><meta http-equiv=""Content-Type"" content=""text/html; charset=ISO-8859-1"" />" & vbCrLf)
+            SB.Append("<head><title>AssetDB Computer Report</title><meta http-equiv=""Content-Type"" content=""text/html; charset=utf-8"" />" & vbCrLf)
             SB.Append("<style type=""text/css"">#software{font-family:Calibri, Arial, Helvetica, sans-serif;width:100%;border-collapse:collapse;}#software td, #software th {font-size:1;border:1px solid #7ba0cd;padding:3px 7px 2px 7px;}" & _
                  "#software th {font-size:1.4em;text-align:left;padding-top:5px;padding-bottom:4px;background-color:#4f81bd;color:#fff;}#software tr.alt td {color:#000;background-color:#d3dfee;}</style>" & vbCrLf)
             SB.Append("</head><body><p><font face=Calibri, Arial, Helvetica, sans-serif><font size=""6""><center><b>AssetDB Computer Report</b></center></p>" & vbCrLf)

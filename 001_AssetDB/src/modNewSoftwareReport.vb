@@ -51,7 +51,7 @@ Module modNewSoftwareReport
             OutputBuilder.Append("<html lang=""en-US"" xml:lang=""en-US"" xmlns=""http://www.w3.org/1999/xhtml"">")
             OutputBuilder.Append("<head>")
             OutputBuilder.Append("<title>AssetDB Software Report</title>")
-            OutputBuilder.Append("<meta http-equiv=""Content-Type"" content=""text/html; charset=ISO-8859-1"" />")
+            OutputBuilder.Append("<meta http-equiv=""Content-Type"" content=""text/html; charset=utf-8"" />")
             OutputBuilder.Append("<style type=""text/css"">")
 
             OutputBuilder.Append("#software")
@@ -122,7 +122,7 @@ Module modNewSoftwareReport
                     ResultsCount += 1
 
                     ' The detail page is written before its index row. Any failure inside it is
-                    ' swallowed there, and the index row still links to it.
+                    ' noted on that page, and the index row still links to it.
                     CreateSubEntry(ModSQL.SafeDataItem(rsSW, "SoftwareInt"), ModSQL.SafeDataItem(rsSW, "SoftwareName"), ModSQL.SafeDataItem(rsSW, "SoftwareVersion"))
 
                     ' Even alternates so every second row gets class alt, which the #software
@@ -160,6 +160,7 @@ Module modNewSoftwareReport
 
         Catch ex As Exception
 
+            OutputBuilder.Append("<p><b>This report is incomplete. An error occurred while it was being built: " & System.Net.WebUtility.HtmlEncode(ex.Message) & "</b></p>")
             Exit Sub
 
         Finally
@@ -206,7 +207,7 @@ Module modNewSoftwareReport
             OutputBuilder.Append("<html lang=""en-US"" xml:lang=""en-US"" xmlns=""http://www.w3.org/1999/xhtml"">")
             OutputBuilder.Append("<head>")
             OutputBuilder.Append("<title>AssetDB Software Report</title>")
-            OutputBuilder.Append("<meta http-equiv=""Content-Type"" content=""text/html; charset=ISO-8859-1"" />")
+            OutputBuilder.Append("<meta http-equiv=""Content-Type"" content=""text/html; charset=utf-8"" />")
             OutputBuilder.Append("<style type=""text/css"">")
 
             OutputBuilder.Append("#software")
@@ -295,6 +296,7 @@ Module modNewSoftwareReport
 
         Catch ex As Exception
 
+            OutputBuilder.Append("<p><b>This page is incomplete. An error occurred while it was being built: " & System.Net.WebUtility.HtmlEncode(ex.Message) & "</b></p>")
             Exit Sub
 
         Finally
