@@ -17,11 +17,11 @@ Module modOpenFiles
     ''' released with NetApiBufferFree.
     ''' </summary>
     Private Declare Unicode Function NetFileEnum Lib "Netapi32" ( _
-    ByVal ServerName As Integer, _
+    ByVal ServerName As IntPtr, _
     ByVal basepath As Integer, _
     ByVal username As Integer, _
     ByVal level As Integer, _
-    ByRef bufptr As Integer, _
+    ByRef bufptr As IntPtr, _
     ByVal prefmaxlen As Integer, _
     ByRef entriesread As Integer, _
     ByRef totalentries As Integer, _
@@ -29,12 +29,12 @@ Module modOpenFiles
 
 
     Private Declare Function NetFileClose Lib "netapi32.dll" _
-    (ByVal ServerName As Integer, _
+    (ByVal ServerName As IntPtr, _
     ByVal FileID As Integer) As Integer
 
 
     Private Declare Function NetApiBufferFree Lib "netapi32.dll" _
-    (ByVal Buffer As Integer) As Integer
+    (ByVal Buffer As IntPtr) As Integer
 
     <StructLayout(LayoutKind.Sequential, Pack:=8, CharSet:=CharSet.Auto)>
     Private Structure FILE_INFO_3
@@ -51,7 +51,7 @@ Module modOpenFiles
         Dim fi3_permission As Integer
         Dim fi3_num_locks As Integer
         Dim fi3_pathname As Long
-        Dim fi3_username As Integer
+        Dim fi3_username As Long
     End Structure
 
     ''' <summary>
@@ -116,7 +116,7 @@ Module modOpenFiles
         ReportProgress("Obtaining list of open files.", Color.Black)
 
         intRetVal = NetFileEnum( _
-        CInt(varServer), _
+        varServer, _
         0, _
         0, _
         3, _
@@ -125,6 +125,8 @@ Module modOpenFiles
         intEntriesRead, _
         intTotalEntries, _
         CInt(0))
+
+        Marshal.FreeCoTaskMem(varServer)
 
         Select Case intRetVal
             Case 0 ' success 
@@ -146,7 +148,7 @@ Module modOpenFiles
 
                         Dim fi As FILE_INFO_3_64
 
-                        Dim ptrApps As New IntPtr(CInt(varResume) + (I * Marshal.SizeOf(fi)))
+                        Dim ptrApps As New IntPtr(varResume.ToInt64() + (I * Marshal.SizeOf(fi)))
                         fi = Marshal.PtrToStructure(ptrApps, GetType(FILE_INFO_3_64))
                         item = LV.Items.Add(fi.fi3_id)
                         ' Four blank subitems are created first so indexes 1-4 exist before being
@@ -181,13 +183,18 @@ Module modOpenFiles
                 Next I
 
                 ' Strings are copied into the list before the buffer is freed.
-                NetApiBufferFree(CInt(varResume))
+                NetApiBufferFree(varResume)
 
-                ReportProgress("Ready", Color.Green)
+                If Err.Number = 0 Then
+                    ReportProgress("Ready", Color.Green)
+                Else
+                    LV.Items.Clear()
+                    ReportProgress("Error obtaining file list : " & Err.Description, Color.Red)
+                End If
 
             Case Else
-                ReportProgress("Error obtaining file list : " & Err.Description, Color.Red)
-                NetApiBufferFree(CInt(varResume))
+                ReportProgress("Error obtaining file list : " & intRetVal, Color.Red)
+                NetApiBufferFree(varResume)
         End Select
 
         LV.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
@@ -204,7 +211,7 @@ Module modOpenFiles
 
         On Error Resume Next
 
-        Dim varServer As Integer
+        Dim varServer As IntPtr
 
         ' An empty name becomes Nothing, which marshals as a null pointer; NetFileClose takes a
         ' null server as the local computer.
@@ -221,12 +228,14 @@ Module modOpenFiles
 
         ReportProgress("Closing file " & ID, Color.Black)
 
-        NetFileClose(varServer, ID)
+        Dim intRetVal As Integer = NetFileClose(varServer, ID)
 
-        If Err.Description = "" Then
+        Marshal.FreeCoTaskMem(varServer)
+
+        If Err.Description = "" AndAlso intRetVal = 0 Then
             ReportProgress("Ready", Color.Green)
         Else
-            ReportProgress("Error closing file " & ID & " : " & Err.Description, Color.Red)
+            ReportProgress("Error closing file " & ID & " : " & If(intRetVal <> 0, CStr(intRetVal), Err.Description), Color.Red)
         End If
 
     End Sub
