@@ -167,10 +167,11 @@ Module modPublicVariables
             sb.Append("'" & Replace(AddRemoveProgramsName, "'", "''") & "'") 'add remove programs name
             sb.Append(")")
 
-            SingleCommand(sb.ToString)
+            Dim ErrMsg As String = SingleCommand(sb.ToString)
+            If ErrMsg.Length > 0 Then Throw New Exception(ErrMsg)
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
