@@ -610,10 +610,12 @@ Public Class frmMain
     Private Sub mnuUploadClientFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuUploadClientFile.Click
         Using Dialog As New OpenFileDialog
             If Dialog.ShowDialog() <> DialogResult.OK Then Exit Sub
-            ' SQLUpload answers False once stored; its error text does not pass as a Boolean and is thrown.
             Try
-                SQLUpload(IO.Path.GetFileName(Dialog.FileName), Dialog.FileName, FileVersionInfo.GetVersionInfo(Dialog.FileName).FileVersion & "")
-                ReportProgress("Uploaded " & Dialog.FileName, Color.Green)
+                If SQLUpload(IO.Path.GetFileName(Dialog.FileName), Dialog.FileName, FileVersionInfo.GetVersionInfo(Dialog.FileName).FileVersion & "") Then
+                    ReportProgress("Uploaded " & Dialog.FileName, Color.Green)
+                Else
+                    ReportProgress("Upload of " & Dialog.FileName & " failed", Color.Red)
+                End If
             Catch ex As Exception
                 ReportProgress("Upload of " & Dialog.FileName & " failed", Color.Red)
             End Try

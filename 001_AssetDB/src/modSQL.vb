@@ -125,8 +125,9 @@ Module modSQL
         Try
             sReturn = ""
 
-            SQLConn = New SqlConnection(ConnectString)
-            SQLConn.Open()
+            If SQLConn.State <> ConnectionState.Open Then
+                SQLConn.Open()
+            End If
             Do
             Loop While SQLConn.State <> ConnectionState.Open
 
@@ -314,7 +315,7 @@ Module modSQL
                 Return True
             Catch ex As Exception
                 DebugLog("Error in CheckIfDatabaseExists(1) : " & ex.Message)
-                ReportScanError("N/A", "N/A", "Database Error", Err.Description, ConnectString)
+                ReportScanError("N/A", "N/A", "Database Error", Err.Description, SQLLogString)
                 CheckIfDatabaseExists = False
             Finally
                 If CommandConn IsNot Nothing Then
@@ -615,6 +616,7 @@ SingleCommand22:
     ''' version. The file is read fully into memory first.
     ''' </summary>
     Public Function SQLUpload(ByVal FileName As String, ByVal FilePath As String, ByVal FileVersion As String) As Boolean
+        Dim SQLTimeOuts As Integer
 
 ' Retries jump back here. The Finally block has already closed CommandConn and set it to Nothing,
 ' and the file is read again on each attempt.
@@ -650,7 +652,7 @@ Step1:
                 ImageStream.Read(PhotoByte, 0, PhotoByte.Length)
                 ImageStream.Close()
             Catch ex As Exception
-
+                Return False
             Finally
                 If ImageStream IsNot Nothing Then
                     ImageStream.Dispose()
@@ -677,6 +679,7 @@ Step1:
 
             oSQLCommand.ExecuteNonQuery()
             oSQLCommand.Dispose()
+            Return True
 
         Catch ex As Exception
             Select Case Err.Description
@@ -708,13 +711,16 @@ Step1:
                     GoTo Step1
 
                 Case "Timeout expired.  The timeout period elapsed prior to completion of the operation or the server is not responding."
-                    GoTo Step1
+                    SQLTimeOuts = SQLTimeOuts + 1
+                    If SQLTimeOuts < 5 Then
+                        GoTo Step1
+                    End If
 
                 Case Else
                     If InStr(Err.Description, "Violation of PRIMARY KEY ") > 0 Then
 
                     Else
-                        Return ex.Message
+                        Return False
                     End If
 
             End Select
@@ -784,6 +790,7 @@ Create_It:
         Catch ex As Exception
             ' Only these two messages rebuild the connection and retry. Each retry creates a new
             ' conn.
+            conn.Dispose()
             If Err.Description = "Invalid attempt to read when no data is present." Then
                 GoTo Create_It
             ElseIf (Err.Description = "Internal connection fatal error.") Then

@@ -52,7 +52,7 @@ Public Class SettingsTests
         Call New Random(7).NextBytes(Data)
         File.WriteAllBytes(FilePath, Data)
 
-        Assert.False(SQLUpload(Name, FilePath, "1.2.3.4"))
+        Assert.True(SQLUpload(Name, FilePath, "1.2.3.4"))
 
         Dim Reader As SqlClient.SqlDataReader = GetSQLDataReader("Select FileData, FileSize, FileVersion from ClientFiles where Filename = '" & Name & "'")
         Assert.True(Reader.Read())
@@ -62,6 +62,10 @@ Public Class SettingsTests
         Reader.Close()
         SingleCommand("Delete from ClientFiles where Filename = '" & Name & "'")
         File.Delete(FilePath)
+
+        ' A file that can't be read stores nothing.
+        Assert.False(SQLUpload(Name, FilePath, "1.2.3.4"))
+        Assert.Equal("", GetSQLField("Select FileSize from ClientFiles where Filename = '" & Name & "'"))
     End Sub
 
 End Class
