@@ -32,13 +32,13 @@ Module modServices
             Try
                 sc = System.ServiceProcess.RemoteServiceController.GetServices(Computer)
             Catch srvEx As Exception
-                ' Err.LastDllError is read here because the exception itself is not inspected.
+                ' The Win32 error code is read from the inner exception.
                 ' 1722 gets its own message.
-                DllErrNum = Err.LastDllError
+                If TypeOf srvEx.InnerException Is System.ComponentModel.Win32Exception Then DllErrNum = DirectCast(srvEx.InnerException, System.ComponentModel.Win32Exception).NativeErrorCode
                 If DllErrNum = 1722 Then
                     Call ReportProgress("The RPC server is unavailable.", System.Drawing.Color.Red)
                 Else
-                    Call ReportProgress("Error: " & Err.LastDllError, Color.Red)
+                    Call ReportProgress("Error: " & srvEx.Message, Color.Red)
                 End If
                 Formx.Cursor = Cursors.Default
                 Call EnableFormx(True)
@@ -104,6 +104,7 @@ Module modServices
             LV.ListViewItemSorter = New ListViewSorter(1, SortOrder.Ascending, "String")
 
         Catch ex As Exception
+            Call ReportProgress("Error: " & ex.Message, Color.Red)
         Finally
             LV.Visible = True
             Formx.Cursor = Cursors.Default
@@ -154,6 +155,7 @@ Module modServices
                 Next
             Next
         Catch ex As Exception
+            Call ReportProgress("Error: " & ex.Message, Color.Red)
         Finally
             If Formx.ToolStripStatusLabel1.ForeColor <> Color.Red Then Call ReportProgress("Ready", Color.Green)
             ' EndUpdate sits in Finally to pair with BeginUpdate, so the list redraws even when
@@ -185,13 +187,13 @@ Module modServices
         s = Nothing
         Exit Sub
 PROC_ERR:
-        MsgBox(Err.Description & vbNewLine & vbNewLine & Err.GetException.InnerException.Message, MsgBoxStyle.Exclamation, "Error Starting Service : " & Service & " on Computer : " & Computer)
+        MsgBox(Err.Description & If(Err.GetException.InnerException Is Nothing, "", vbNewLine & vbNewLine & Err.GetException.InnerException.Message), MsgBoxStyle.Exclamation, "Error Starting Service : " & Service & " on Computer : " & Computer)
         If Not s Is Nothing Then s.Dispose()
         s = Nothing
     End Sub
 
     ''' <summary>
-    ''' With Resume Next a failed Pause is not reported and the timer is still enabled, polling for
+    ''' A failed Pause is reported, and only a successful one enables the timer, polling for
     ''' "Paused".
     ''' </summary>
     Public Sub PauseService(ByVal Computer As String, ByVal Service As String)
@@ -202,7 +204,7 @@ PROC_ERR:
         s = New System.ServiceProcess.RemoteServiceController(Service, Computer)
         Call ReportProgress("Sending service start control", Color.Black)
         s.Pause()
-        Formx.tmrServiceTimer.Enabled = True
+        If Err.Number = 0 Then Formx.tmrServiceTimer.Enabled = True Else Call ReportProgress("Error: " & Err.Description, Color.Red)
         If Not s Is Nothing Then s.Dispose()
         s = Nothing
     End Sub
@@ -236,8 +238,11 @@ PROC_ERR:
         oService.StopService()
 
         Call ReportProgress("Sending delete command", Color.Black)
+        Err.Clear()
         retVal = oService.Delete()
-        If retVal = 0 Then
+        If Err.Number <> 0 Then
+            Call ReportProgress("Service delete failed: " & Err.Description, Color.Red)
+        ElseIf retVal = 0 Then
             Call ReportProgress("Service deleted successfully", Color.Black)
         Else
             Call ReportProgress("Service delete failed", Color.Red)
@@ -329,6 +334,7 @@ PROC_ERR:
                     'Add name to list of running dependent services
                     strList = strList & dependsOn(i).DisplayName.ToString & vbCrLf
                 End If
+                If Not objDependent Is Nothing Then objDependent.Dispose()
             Next
             'All dependent services have been checked
 
@@ -343,8 +349,9 @@ PROC_ERR:
             End If
         End If
         Call ReportProgress("Sending service stop control", Color.Black)
+        Err.Clear()
         objService.Stop()
-        Formx.tmrServiceTimer.Enabled = True
+        If Err.Number = 0 Then Formx.tmrServiceTimer.Enabled = True Else Call ReportProgress("Error: " & Err.Description, Color.Red)
         If Not objService Is Nothing Then objService.Dispose()
         objService = Nothing
     End Sub
