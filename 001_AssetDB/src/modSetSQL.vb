@@ -36,13 +36,15 @@ Module modSetSQL
                 ' A stopped service is left stopped.
                 If WinServ.Status = ServiceControllerStatus.Running Then
                     WinServ.Stop()
-                    ' Stop returns before the service has stopped, so this pause gives it time
-                    ' before Start.
-                    Thread.Sleep(3000)
+                    ' Stop returns before the service has stopped, so wait until it reports
+                    ' stopped before Start.
+                    WinServ.WaitForStatus(ServiceControllerStatus.Stopped)
                     WinServ.Start()
                 End If
+                SQLNow = True
             End If
         Catch ex As Exception
+            SQLNow = False
         Finally
             p.Dispose()
             r = Nothing

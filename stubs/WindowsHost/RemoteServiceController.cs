@@ -119,6 +119,11 @@ namespace System.ServiceProcess
             Start();
         }
 
+        public void WaitForStatus(ServiceControllerStatus desiredStatus)
+        {
+            while (Status != desiredStatus) Threading.Thread.Sleep(250);
+        }
+
         public void WaitForStatus(ServiceControllerStatus desiredStatus, TimeSpan timeout)
         {
             DateTime until = DateTime.Now + timeout;
