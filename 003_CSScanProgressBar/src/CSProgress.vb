@@ -68,9 +68,9 @@ Public Class CSProgress
 
         Me.Tag = "Free"
 
-        Dim Img1 As New Bitmap(Me.PictureBox1.Width, Me.PictureBox1.Height)
         PictureBox1.Width = Me.ClientRectangle.Width - PictureBox1.Left
         PictureBox1.Height = Me.ClientRectangle.Height
+        Dim Img1 As New Bitmap(Me.PictureBox1.Width, Me.PictureBox1.Height)
 
 
         DrawBackGround(Img1, PictureBox1)
@@ -143,6 +143,7 @@ Public Class CSProgress
                 DrawingPen.Color = Color.AliceBlue
 
             Else
+                If bColorMinusGreenClr > 255 Then bColorMinusGreenClr = 255
                 DrawingPen.Color = Color.FromArgb(aColorMinusRedClr, bColorMinusGreenClr, cColorMinusBlueClr)
 
             End If
@@ -205,8 +206,11 @@ Public Class CSProgress
 
         MainDraw.Dispose()
         DrawingPen.Dispose()
+        MainFont.Dispose()
 
+        Dim OldImage As System.Drawing.Image = piccy.Image
         piccy.Image = img
+        If OldImage IsNot Nothing AndAlso OldImage IsNot img Then OldImage.Dispose()
         ' DoEvents lets the new image paint even while the caller keeps the UI thread busy.
         Windows.Forms.Application.DoEvents()
 
@@ -247,7 +251,9 @@ Public Class CSProgress
 
         MainDraw.Dispose()
         DrawingPen.Dispose()
+        Dim OldImage As System.Drawing.Image = piccy.Image
         piccy.Image = img
+        If OldImage IsNot Nothing AndAlso OldImage IsNot img Then OldImage.Dispose()
         Windows.Forms.Application.DoEvents()
     End Sub
 
