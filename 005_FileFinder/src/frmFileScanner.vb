@@ -292,7 +292,7 @@ Public Class frmFileScanner
 
     End Sub
 
-    Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
+    Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged, txtStartPath.TextChanged
 
         '//	Purpose:	Displays the file name that results will be stored in
         '// -----------------------------------------------------------------------------------------------
