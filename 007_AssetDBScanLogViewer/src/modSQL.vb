@@ -8,6 +8,8 @@ Module modSQL
 
   Public Function GetSQLField(ByVal SQL As String) As String
 
+    Dim Retried As Boolean = False
+
 TryConnect:
 
     GetSQLField = Nothing
@@ -41,16 +43,21 @@ TryConnect:
         If myDataReader(0) IsNot DBNull.Value Then
           GetSQLField = myDataReader(0)
         Else : GetSQLField = ""
+          CloseReaderAndConnection(myDataReader, mySqlConnection)
           Exit Function
         End If
       End If
     Catch ex As Exception
-      ' Only these two exact message texts restart from TryConnect. Any other error falls through
+      ' Only these two exact message texts restart from TryConnect, and only once. Any other error falls through
       ' to cleanup, and the result stays Nothing.
-      If Err.Description = "Invalid attempt to read when no data is present." Then
+      If Err.Description = "Invalid attempt to read when no data is present." AndAlso Not Retried Then
+        Retried = True
+        CloseReaderAndConnection(myDataReader, mySqlConnection)
         GoTo TryConnect
       End If
-      If Err.Description = "Internal connection fatal error." Then
+      If Err.Description = "Internal connection fatal error." AndAlso Not Retried Then
+        Retried = True
+        CloseReaderAndConnection(myDataReader, mySqlConnection)
         GoTo TryConnect
       End If
     End Try
@@ -111,7 +118,7 @@ TryConnect:
     Dim strSQLComm As SqlClient.SqlCommand
 
     Try
-      If myDataReader.IsClosed = False Then myDataReader.Close()
+      If myDataReader IsNot Nothing AndAlso myDataReader.IsClosed = False Then myDataReader.Close()
       ' The shared oSQLConn must be closed before its ConnectionString can be set again.
       If oSQLConn.State <> ConnectionState.Closed Then oSQLConn.Close()
     Catch ex As Exception
@@ -148,6 +155,14 @@ TryConnect:
     End If
 
   End Function
+
+  Private Sub CloseReaderAndConnection(ByVal Reader As SqlClient.SqlDataReader, ByVal Conn As SqlClient.SqlConnection)
+    Try
+      If Reader IsNot Nothing AndAlso Reader.IsClosed = False Then Reader.Close()
+      If Conn IsNot Nothing AndAlso Conn.State <> ConnectionState.Closed Then Conn.Close()
+    Catch ex As Exception
+    End Try
+  End Sub
 
   Public Sub AssetCommand(ByVal SQL As String)
 
@@ -189,8 +204,8 @@ TryConnect:
       Catch ex As Exception
 
 
-        ' Only these exact message texts cause another attempt. Any other error ends the loop
-        ' without rethrowing.
+        ' Only these exact message texts cause another attempt. Timeouts and any other error
+        ' are rethrown.
         Select Case Err.Description
           Case "The connection was not closed. The connection's current state is connecting."
             GoTo TryCommandAgain
@@ -209,11 +224,11 @@ TryConnect:
           Case "ExecuteNonQuery requires an open and available Connection. The connection's current state is closed."
             GoTo TryCommandAgain
           Case "A transport-level error has occurred during connection clean-up. (provider: TCP Provider, error: 0 - The specified network name is no longer available.)Timeout expired.  The timeout period elapsed prior to completion of the operation or the server is not responding."
-            GoTo TryCommandAgain
+            Throw
           Case "Timeout expired.  The timeout period elapsed prior to completion of the operation or the server is not responding."
-            GoTo TryCommandAgain
+            Throw
           Case Else
-            Exit Do
+            Throw
         End Select
       Finally
         If CommandConn IsNot Nothing Then
