@@ -133,8 +133,8 @@ Public Class AssetDBRemoteInstaller
     ''' </summary>
     Private Function CreatePackage(ByVal PackageName As String) As ClassPackageDeployer.Package
         Dim Package As New ClassPackageDeployer.Package
+        Dim Rs As SqlClient.SqlDataReader = Nothing
         Try
-            Dim Rs As SqlClient.SqlDataReader
             ' Single quotes are doubled so the package name stays inside the SQL string literal.
             Rs = GetSQLDataReader("SELECT * FROM SoftwareDeployment WHERE (PackageName = '" & Replace(PackageName, "'", "''") & "') AND (NOT (StepType IS NULL)) ORDER BY StepOrder")
             If SafeDataReader(Rs) Then
@@ -149,11 +149,12 @@ Public Class AssetDBRemoteInstaller
                     Package.Methods(Package.Methods.Length - 1) = GetMethod(PackageName, SafeDataItem(Rs, "StepOrder"))
                 End While
             End If
+        Catch ex As Exception
+
+        Finally
             If Rs IsNot Nothing Then
                 Rs.Close()
             End If
-        Catch ex As Exception
-
         End Try
 
         Return Package
@@ -164,9 +165,9 @@ Public Class AssetDBRemoteInstaller
     ''' </summary>
     Private Function GetMethod(ByVal PackageName As String, ByVal StepNumber As Integer) As ClassPackageDeployer.Method
         Dim Method As New ClassPackageDeployer.Method
+        Dim Rs As SqlClient.SqlDataReader = Nothing
         Try
 
-            Dim Rs As SqlClient.SqlDataReader
             Rs = GetSQLDataReader("Select * from SoftwareDeployment Where PackageName ='" & Replace(PackageName, "'", "''") & "' and StepOrder ='" & StepNumber & "'")
             If SafeDataReader(Rs) Then
                 While Rs.Read
@@ -208,9 +209,12 @@ Public Class AssetDBRemoteInstaller
 
                 End While
             End If
-            Rs.Close()
         Catch ex As Exception
 
+        Finally
+            If Rs IsNot Nothing Then
+                Rs.Close()
+            End If
         End Try
 
         Return Method
