@@ -52,6 +52,9 @@ Public Class ClassUDPListener
                         ' it like any other incoming text.
                         RaiseEvent DataArrival("Listening on " & ListeningAddress & ":" & Port)
                         Return True
+                    Catch ex As SocketException When ex.SocketErrorCode = SocketError.AddressAlreadyInUse
+                        ' Port taken, pick another
+                        Continue Do
                     Catch ex As Exception
                         Exit Do
                     End Try
@@ -66,6 +69,9 @@ Public Class ClassUDPListener
                         Me.thdUdp.Start()
                         RaiseEvent DataArrival("Listening on " & ListeningAddress & ":" & Port)
                         Return True
+                    Catch ex As SocketException When ex.SocketErrorCode = SocketError.AddressAlreadyInUse
+                        ' Port taken, pick another
+                        Continue Do
                     Catch ex As Exception
                         ' Nope
                     End Try
