@@ -42,7 +42,7 @@ Public Class ClassUDPSender
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 
