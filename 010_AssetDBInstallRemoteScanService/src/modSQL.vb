@@ -12,15 +12,22 @@ Module modSQL
 
     ''' <summary>
     ''' Runs one non-query. Returns "" on success, or the error message for an error that is not
-    ''' retried.
+    ''' retried or that is still failing after the last retry.
     ''' </summary>
     Public Function SingleCommand(ByVal SQL As String) As String
 
         Dim CommandCommand As SqlCommand
+        Dim Attempts As Integer = 0
+        Const MaxAttempts As Integer = 5
         SingleCommand = ""
 
-        ' Exits only through Exit Do, on success or on an error not listed below.
+        ' Exits only through Exit Do, on success, on an error not listed below, or when the
+        ' listed errors have used up MaxAttempts tries.
         Do While True
+
+            If Attempts > 0 Then
+                System.Threading.Thread.Sleep(1000 * Attempts)
+            End If
 
             CommandCommand = Nothing
             ' Each pass uses a new connection, so a failed one is never reused.
@@ -94,6 +101,12 @@ Module modSQL
                         Exit Do
 
                 End Select
+
+                Attempts += 1
+                If Attempts >= MaxAttempts Then
+                    SingleCommand = ex.Message
+                    Exit Do
+                End If
 
             Finally
 
