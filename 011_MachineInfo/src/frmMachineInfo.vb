@@ -26,7 +26,6 @@ Public Class frmMachineInfo
         End If
 		' Set here so Timer2 only needs SoftwareComplete and MainComplete to close the form.
 		SoftwareInstallComplete = True
-		DebugMI = True
 		' The whole command line is split on commas, so a connection string passed here must not
 		' contain one. One value gives the computer name, with settings from the registry. Two
 		' values do the same with debug output on. More values give the return handle, computer,
@@ -51,6 +50,7 @@ Public Class frmMachineInfo
                 If DBServer.Length = 0 Then
                     If modPublic.DebugMI = True Then Call modPublic.DebugOut(Comp, "DBServer is not specified, cannot continue")
                     Me.Close()
+                    Exit Sub
                 End If
                 ConnectString = "Data Source=" & DBServer & ";Initial Catalog=CompulsionAsset;Trusted_Connection=yes;Application Name=AssetDB-MachineInfo"
             Else
@@ -82,6 +82,7 @@ Public Class frmMachineInfo
                 If DBServer.Length = 0 Then
                     If modPublic.DebugMI = True Then Call modPublic.DebugOut(Comp, "DBServer is not specified, cannot continue")
                     Me.Close()
+                    Exit Sub
                 End If
                 ConnectString = "Data Source=" & DBServer & ";Initial Catalog=CompulsionAsset;Trusted_Connection=yes;Application Name=AssetDB-MachineInfo"
             Else
