@@ -132,7 +132,7 @@ ComputerMatched:
                                 DebugOut(Computer, "Potential active package removed (SQL Filter has not returned a valid DataReader, or the datareader did not return any records): " & NewCollection(X))
                             End If
                             NewCollection.Remove(NewCollection(X))
-
+                            If rdr2 Is Nothing = False Then rdr2.Close()
                         End If
                     Else
                         If DebugMI = True Then
