@@ -131,7 +131,7 @@ Module modSNMP
     End Function
     Public Function GetSNMPDescription(ByRef IPAddress As String, ByRef Community As String) As String
         On Error Resume Next
-        Dim SNMPWalkResult As modSWMPWalk.SNMPWalkResult
+        Dim SNMPWalkResult As modSNMPWalk.SNMPWalkResult
         SNMPWalkResult = GetSNMPResponse(IPAddress, Community, ".1.3.6.1.2.1.1.1.0", False)
         GetSNMPDescription = SNMPWalkResult.ReturnValue
         ' Only "Error" is cleared; other failure texts such as "Timeout/No Value" are returned
@@ -142,7 +142,7 @@ Module modSNMP
     End Function
     Public Function GetSNMPContact(ByRef IPAddress As String, ByRef Community As String) As String
         On Error Resume Next
-        Dim SNMPWalkResult As modSWMPWalk.SNMPWalkResult
+        Dim SNMPWalkResult As modSNMPWalk.SNMPWalkResult
         SNMPWalkResult = GetSNMPResponse(IPAddress, Community, ".1.3.6.1.2.1.1.4.0", False)
         GetSNMPContact = SNMPWalkResult.ReturnValue
         If GetSNMPContact = "Error" Then
@@ -152,7 +152,7 @@ Module modSNMP
     Public Function GetSNMPName(ByRef IPAddress As String, ByRef Community As String) As String
 
         On Error Resume Next
-        Dim SNMPWalkResult As modSWMPWalk.SNMPWalkResult
+        Dim SNMPWalkResult As modSNMPWalk.SNMPWalkResult
         SNMPWalkResult = GetSNMPResponse(IPAddress, Community, ".1.3.6.1.2.1.1.5.0", False)
         GetSNMPName = SNMPWalkResult.ReturnValue
         If GetSNMPName = "Error" Then
@@ -162,7 +162,7 @@ Module modSNMP
     End Function
     Public Function GetSNMPLocation(ByRef IPAddress As String, ByRef Community As String) As String
         On Error Resume Next
-        Dim SNMPWalkResult As modSWMPWalk.SNMPWalkResult
+        Dim SNMPWalkResult As modSNMPWalk.SNMPWalkResult
         SNMPWalkResult = GetSNMPResponse(IPAddress, Community, ".1.3.6.1.2.1.1.6.0", False)
         GetSNMPLocation = SNMPWalkResult.ReturnValue
         If GetSNMPLocation = "Error" Then
@@ -171,7 +171,7 @@ Module modSNMP
     End Function
     Public Function GetSNMPMACAddress(ByRef IPAddress As String, ByRef Community As String) As String
         On Error Resume Next
-        Dim SNMPWalkResult As modSWMPWalk.SNMPWalkResult
+        Dim SNMPWalkResult As modSNMPWalk.SNMPWalkResult
         Dim interfaceResult As String
         Dim interfaces As String = ""
         Dim j As Short
@@ -219,7 +219,7 @@ Module modSNMP
         ' Reset before drawing because GraphCartridge uses TextLines as the row number of each new
         ' bar.
         TextLines = 0
-        Dim SNMPWalkResult As modSWMPWalk.SNMPWalkResult
+        Dim SNMPWalkResult As modSNMPWalk.SNMPWalkResult
         Dim FPM As String
         Dim SerialNo As String
         Dim PageCount As String
@@ -355,7 +355,7 @@ Module modSNMP
         On Error Resume Next
         ListView.Items.Clear()
         ListView.Visible = False
-        Dim SNMPWalkResult As modSWMPWalk.SNMPWalkResult
+        Dim SNMPWalkResult As modSNMPWalk.SNMPWalkResult
         Dim Device As String
         Dim PortID As String
         Dim PortType As String

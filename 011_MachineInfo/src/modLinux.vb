@@ -52,11 +52,11 @@ Module modLinux
 
         Dim DiskArray() As LinuxDisk = Nothing
         Dim CDisk As LinuxDisk
-        Dim SnmpResult As modSWMPWalk.SNMPWalkResult
+        Dim SnmpResult As modSNMPWalk.SNMPWalkResult
         Dim SNMPWalkCollection As ArrayList
         Dim DiskCounter As Integer
         Try
-            SNMPWalkCollection = modSWMPWalk.SNMPWalkStart("1.3.6.1.4.1.2021.9", Community, IPAddress)
+            SNMPWalkCollection = modSNMPWalk.SNMPWalkStart("1.3.6.1.4.1.2021.9", Community, IPAddress)
 
             DiskCounter = 0
             For Each SnmpResult In SNMPWalkCollection
@@ -182,7 +182,7 @@ Module modLinux
         Dim ProcessorName As String = ""
         Dim ProcessorIndex As Integer
 
-        Dim SnmpResult As modSWMPWalk.SNMPWalkResult
+        Dim SnmpResult As modSNMPWalk.SNMPWalkResult
         Dim SNMPWalkCollection As ArrayList
 
         ProcessorCount = 0
@@ -190,7 +190,7 @@ Module modLinux
         Try
 
             'hrDeviceType
-            SNMPWalkCollection = modSWMPWalk.SNMPWalkStart("1.3.6.1.2.1.25.3.2.1.3", Community, IPAddress) 'hrDeviceType
+            SNMPWalkCollection = modSNMPWalk.SNMPWalkStart("1.3.6.1.2.1.25.3.2.1.3", Community, IPAddress) 'hrDeviceType
             For Each SnmpResult In SNMPWalkCollection
                 If SnmpResult.ReturnValue.Length > 0 Then
                     If ProcessorName.Length = 0 Then
@@ -208,13 +208,13 @@ Module modLinux
         End Try
     End Function
     Private Function GetMacAddress(IPAddress As String, Community As String) As String
-        Dim SnmpResult As modSWMPWalk.SNMPWalkResult
+        Dim SnmpResult As modSNMPWalk.SNMPWalkResult
         Dim SNMPWalkCollection As ArrayList
         Dim EthernetName As String
         GetMacAddress = ""
         Try
 
-            SNMPWalkCollection = modSWMPWalk.SNMPWalkStart("1.3.6.1.2.1.2.2.1.6", Community, IPAddress)
+            SNMPWalkCollection = modSNMPWalk.SNMPWalkStart("1.3.6.1.2.1.2.2.1.6", Community, IPAddress)
             For Each SnmpResult In SNMPWalkCollection
                 If SnmpResult.ReturnValue.Length > 0 Then
                     'get the ethernet name for interface index

@@ -1,4 +1,4 @@
-Module modSWMPWalk
+Module modSNMPWalk
 
     Public Structure SNMPWalkResult
 
