@@ -161,7 +161,7 @@ Public Class frmDeployNow
         End Try
 
     End Sub
-    Private Sub txtReturnBox_TextChanged(ByVal sende0r As Object, ByVal e As System.EventArgs) Handles txtReturnBox.TextChanged
+    Private Sub txtReturnBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtReturnBox.TextChanged
         Try
             Dim s As String = txtReturnBox.Text
             ' The helper sets this hidden box's text as "computer Ð message Ð ARGB colour"; a

@@ -671,7 +671,7 @@ Public Class frmSoftwareDeployment
         End Try
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCheckCurrentProgress.Click
+    Private Sub cmdCheckCurrentProgress_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCheckCurrentProgress.Click
         Try
             Dim SR As SqlClient.SqlDataReader
             Dim LI As ListViewItem
@@ -1004,7 +1004,7 @@ Public Class frmSoftwareDeployment
         End Try
     End Sub
 
-    Private Sub Button2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Try
             lvwAutoPackages.Items.Clear()
             lvwAutoPackages.Columns.Clear()

@@ -100,7 +100,7 @@ Public Class frmTrace
 
     End Sub
 
-    Private Sub lvwTrace_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvwTrace.DoubleClick
+    Private Sub lvwTrace_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvwTrace.DoubleClick
         If lvwTrace.Items.Count = 0 Then Exit Sub
         If lvwTrace.SelectedItems.Count <> 1 Then Exit Sub
         If lvwTrace.SelectedItems(0).SubItems(1).Text = "" Then Exit Sub
