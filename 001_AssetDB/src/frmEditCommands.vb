@@ -123,12 +123,12 @@ Public Class frmEditCommands
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         On Error Resume Next
-        Dim ProgramKey, CaptionKey, DirectoryKey, EnabledKey As String
-        Dim RunAsKey, DomainKey, UsernameKey, PasswordKey, ProgramNameKey, ProgramParameters As String
+        Dim CommandKey, CaptionKey, DirectoryKey, EnabledKey As String
+        Dim RunAsKey, DomainKey, UsernameKey, PasswordKey, ProgramKey, ParametersKey As String
 
         ' Value names are "Tool", the number, then the field; tool 3 gives "Tool3Command",
         ' "Tool3Caption" and so on.
-        ProgramKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Command"
+        CommandKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Command"
         CaptionKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Caption"
         EnabledKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Enabled"
         RunAsKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "RunAs"
@@ -136,19 +136,19 @@ Public Class frmEditCommands
         UsernameKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Username"
         PasswordKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Password"
         DirectoryKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Directory"
-        ProgramNameKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Program"
-        ProgramParameters = "Tool" & CStr(Val(CStr(ToolMenu))) & "Parameters"
+        ProgramKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Program"
+        ParametersKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Parameters"
 
         ' Only the caption, directory and enabled columns of the row are updated here; the full
         ' command shows after the form is reopened.
         lvwCommands.Items.Item(CInt(ToolMenu)).SubItems(2).Text = txtCaption.Text
         lvwCommands.Items.Item(CInt(ToolMenu)).SubItems(3).Text = txtDirectory.Text
         SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", DirectoryKey, txtDirectory.Text)
-        SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", ProgramNameKey, txtProgram.Text)
-        SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", ProgramParameters, txtParameters.Text)
+        SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", ProgramKey, txtProgram.Text)
+        SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", ParametersKey, txtParameters.Text)
         SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", CaptionKey, txtCaption.Text)
         ' The command GetToolCommands reads: the Directory box alone, or directory\program parameters.
-        SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", ProgramKey, If(txtProgram.Text = "", txtDirectory.Text, txtDirectory.Text & "\" & txtProgram.Text & " " & txtParameters.Text))
+        SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", CommandKey, If(txtProgram.Text = "", txtDirectory.Text, txtDirectory.Text & "\" & txtProgram.Text & " " & txtParameters.Text))
         If Me.CheckBox1.Checked = True Then
             ' Stored as "1" or "0" so FillBoxes can read it back through Val.
             SaveString("", Microsoft.Win32.RegistryHive.CurrentUser, "software\Compulsion\AssetDB", EnabledKey, "1")
