@@ -84,7 +84,7 @@ Public Class frmEditCommands
         ' and Button1_Click saves to that tool.
         ToolMenu = CShort(lvwCommands.SelectedItems(0).Text)
         item = lvwCommands.SelectedItems(0)
-        txtCaption.Text = CStr(item.SubItems(2).Text)
+        txtCaption.Text = item.SubItems(2).Text
         If item.SubItems(1).Text = "Yes" Then
             Me.CheckBox1.Checked = True
         Else
@@ -93,7 +93,7 @@ Public Class frmEditCommands
 
         If GetString("", Microsoft.Win32.RegistryHive.CurrentUser, "Software\Compulsion\AssetDB", "Tool" & CStr(ToolMenu) & "Program", False) = "" Then
             ' With no Program value, the Command column text is put into the Directory box.
-            txtDirectory.Text = CStr(item.SubItems(3).Text)
+            txtDirectory.Text = item.SubItems(3).Text
             chkRunAsUser.Checked = False
             txtDomain.Text = ""
             txtUsername.Text = ""
@@ -128,16 +128,16 @@ Public Class frmEditCommands
 
         ' Value names are "Tool", the number, then the field; tool 3 gives "Tool3Command",
         ' "Tool3Caption" and so on.
-        CommandKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Command"
-        CaptionKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Caption"
-        EnabledKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Enabled"
-        RunAsKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "RunAs"
-        DomainKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Domain"
-        UsernameKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Username"
-        PasswordKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Password"
-        DirectoryKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Directory"
-        ProgramKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Program"
-        ParametersKey = "Tool" & CStr(Val(CStr(ToolMenu))) & "Parameters"
+        CommandKey = "Tool" & CStr(ToolMenu) & "Command"
+        CaptionKey = "Tool" & CStr(ToolMenu) & "Caption"
+        EnabledKey = "Tool" & CStr(ToolMenu) & "Enabled"
+        RunAsKey = "Tool" & CStr(ToolMenu) & "RunAs"
+        DomainKey = "Tool" & CStr(ToolMenu) & "Domain"
+        UsernameKey = "Tool" & CStr(ToolMenu) & "Username"
+        PasswordKey = "Tool" & CStr(ToolMenu) & "Password"
+        DirectoryKey = "Tool" & CStr(ToolMenu) & "Directory"
+        ProgramKey = "Tool" & CStr(ToolMenu) & "Program"
+        ParametersKey = "Tool" & CStr(ToolMenu) & "Parameters"
 
         ' Only the caption, directory and enabled columns of the row are updated here; the full
         ' command shows after the form is reopened.
