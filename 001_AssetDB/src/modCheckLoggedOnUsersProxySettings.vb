@@ -16,13 +16,13 @@ Module modCheckLoggedOnUsersProxySettings
     ''' labels as they were.
     ''' </summary>
     Public Sub CheckUsersProxySettings(ByVal Computer As String)
-        Dim objHKCU As RegistryKey
+        Dim objHKU As RegistryKey
         Dim arrSubkeys() As String
 
         Try
             ' GET THE USERS SID
-            objHKCU = RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
-            arrSubkeys = objHKCU.GetSubKeyNames()
+            objHKU = RemoteRegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.Users, Computer)
+            arrSubkeys = objHKU.GetSubKeyNames()
             For Each subkey As String In arrSubkeys
 
                 ' Names of 20 characters or fewer, such as .DEFAULT and S-1-5-18, are not user

@@ -11,7 +11,7 @@ Module modDriveHistory
         Dim TempHistory As StringBuilder
         Dim DriveHistory() As String
         Dim DriveHistoryDates() As String
-        Dim UpdateSQL As String = ""
+        Dim FullHistory As String = ""
         Dim LastDate As Date
 
         TempHistory = New StringBuilder()
@@ -61,11 +61,11 @@ Module modDriveHistory
                 ' FILO - with add / remove 
                 While TempHistory.Length >= 7000
 
-                    UpdateSQL = TempHistory.ToString()
+                    FullHistory = TempHistory.ToString()
                     TempHistory.Length = 0
 
                     ' remove dates from the beginning of the History field
-                    TempHistory.Append(RemoveFirstDriveHistoryEntry(UpdateSQL))
+                    TempHistory.Append(RemoveFirstDriveHistoryEntry(FullHistory))
 
                     ' loop until string is <  7000 (i.e. not full)
                 End While
@@ -79,11 +79,11 @@ Module modDriveHistory
 
                 While TempHistory.Length >= 7000
 
-                    UpdateSQL = TempHistory.ToString()
+                    FullHistory = TempHistory.ToString()
                     TempHistory.Length = 0
 
                     ' remove dates from the beginning of the History field
-                    TempHistory.Append(RemoveFirstDriveHistoryEntry(UpdateSQL))
+                    TempHistory.Append(RemoveFirstDriveHistoryEntry(FullHistory))
 
                     ' loop until string is <  7000 (i.e. not full)
                 End While
@@ -98,11 +98,11 @@ Module modDriveHistory
 
             While TempHistory.Length >= 7000
 
-                UpdateSQL = TempHistory.ToString()
+                FullHistory = TempHistory.ToString()
                 TempHistory.Length = 0
 
                 ' remove dates from the beginning of the History field
-                TempHistory.Append(RemoveFirstDriveHistoryEntry(UpdateSQL))
+                TempHistory.Append(RemoveFirstDriveHistoryEntry(FullHistory))
 
                 ' loop until string is <  7000 (i.e. not full)
             End While

@@ -309,7 +309,7 @@ PROC_ERR:
         On Error Resume Next
         Dim objService As System.ServiceProcess.RemoteServiceController
         Dim dependsOn() As System.ServiceProcess.RemoteServiceController
-        Dim strError As Boolean
+        Dim DependentRunning As Boolean
         Dim strList As String
         ServiceWhat = "Stopped"
         Call ReportProgress("Connecting to service manager", Color.Black)
@@ -330,7 +330,7 @@ PROC_ERR:
                 'Check if the dependent service is stopped already
                 If objDependent.Status <> ServiceProcess.ServiceControllerStatus.Stopped Then
                     'The dependent service is not stopped
-                    strError = True
+                    DependentRunning = True
                     'Add name to list of running dependent services
                     strList = strList & dependsOn(i).DisplayName.ToString & vbCrLf
                 End If
@@ -341,7 +341,7 @@ PROC_ERR:
             'Add the possible solution to strList
             strList = strList & vbCrLf & "Please stop those services first"
             'If any of the dependent services are not stopped, cancel stopping service
-            If strError = True Then
+            If DependentRunning = True Then
                 MsgBox(strList, MsgBoxStyle.Exclamation, "Unable to Stop Selected Service")
                 If Not objService Is Nothing Then objService.Dispose()
                 objService = Nothing

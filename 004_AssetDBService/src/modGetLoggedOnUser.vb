@@ -11,7 +11,7 @@ Module modGetLoggedOnUser
 
         GetUserName = ""
 
-        Dim hkcu As RegistryKey
+        Dim hku As RegistryKey
         Dim sSubKey() As String
         Dim subKey() As String
 
@@ -42,8 +42,8 @@ Module modGetLoggedOnUser
 
 
             ' HKEY_USERS holds one key per loaded profile.
-            hkcu = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.Users, Computer)
-            Dim Root As RegistryKey = hkcu.OpenSubKey("")
+            hku = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.Users, Computer)
+            Dim Root As RegistryKey = hku.OpenSubKey("")
             sSubKey = Root.GetSubKeyNames
 
             For i As Integer = 0 To sSubKey.Length - 1
