@@ -226,8 +226,8 @@ Module modScanSoftware
         End Try
 
         AddProgress(Scan, "1")
-        Dim MaxPercent As Integer = 51
-        Dim minpercent As Integer = 90
+        Dim StartPercent As Integer = 51
+        Dim EndPercent As Integer = 90
         GroupCount = 0.04
 
         Dim X86Software As SoftwareEntryType
@@ -293,7 +293,7 @@ Module modScanSoftware
                 If CStr(ArrayDir(cnt)).Length < 10 Then
 
                     SubArr = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData\" + CStr(ArrayDir(cnt)) + "\Products").GetSubKeyNames()
-                    GroupCount = (minpercent - MaxPercent) / UBound(SubArr)
+                    GroupCount = (EndPercent - StartPercent) / UBound(SubArr)
 
                     For cnt3 = LBound(SubArr) To UBound(SubArr)
                      
@@ -530,8 +530,8 @@ Module modScanSoftware
 
         ReDim InstalledSoftware(1000)
         h = 0
-        Dim MaxPercent As Integer = 51
-        Dim minpercent As Integer = 90
+        Dim StartPercent As Integer = 51
+        Dim EndPercent As Integer = 90
         Dim GroupCount As Double
 
 
@@ -552,7 +552,7 @@ Module modScanSoftware
 
             ArrayDir = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Uninstall").GetSubKeyNames()
 
-            GroupCount = (minpercent - MaxPercent) / UBound(ArrayDir)
+            GroupCount = (EndPercent - StartPercent) / UBound(ArrayDir)
             For cnt = LBound(ArrayDir) To UBound(ArrayDir)
                 If InStr(ArrayDir(cnt), "{2A4FA") > 0 Then
                     Debug.Print(ArrayDir(cnt))
@@ -593,8 +593,8 @@ Module modScanSoftware
             InstalledSoftware(h).RegisteredOwner = ""
             h = h + 1
         End If
-            MaxPercent = 90
-            minpercent = 95
+            StartPercent = 90
+            EndPercent = 95
             'altenative way of getting products installed by the new MSI's 
             ArrayDir = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData").GetSubKeyNames()
 
@@ -607,7 +607,7 @@ Module modScanSoftware
 
                     SubArr = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, Scan.IPAddress).OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Installer\UserData\" + CStr(ArrayDir(cnt)) + "\Products").GetSubKeyNames()
 
-                    GroupCount = (minpercent - MaxPercent) / UBound(SubArr)
+                    GroupCount = (EndPercent - StartPercent) / UBound(SubArr)
 
                     For cnt3 = LBound(SubArr) To UBound(SubArr)
                         Application.DoEvents()
