@@ -187,8 +187,8 @@ Module modDriveGraph
                     ' The curve height at column px, interpolated linearly between the two
                     ' samples. The column is painted from the top edge down to this point, so the
                     ' gradient shows only below the curve.
-                    OldX = GraphHeight + 40 - (GraphEntry(i).Space * Rate) + (DeltaPerPixel * (px - xVal))
-                    g.DrawLine(Pens.LightSkyBlue, px + 81, 41, px + 81, OldX)
+                    OldX = GraphHeight + TopStartOffset - (GraphEntry(i).Space * Rate) + (DeltaPerPixel * (px - xVal))
+                    g.DrawLine(Pens.LightSkyBlue, px + 81, TopStartOffset + 1, px + 81, OldX)
                 Next
 
             End If
@@ -196,7 +196,7 @@ Module modDriveGraph
         'DRAW LINE
         myPen.Color = Color.Black
         g.DrawLine(myPen, 80, TopStartOffset, Piccy.Width - 20, TopStartOffset)
-        EndOldDate = GraphHeight + 40
+        EndOldDate = GraphHeight + TopStartOffset
         g.DrawLine(myPen, 80, TopStartOffset, 80, EndOldDate)
         g.DrawLine(myPen, Piccy.Width - 20, TopStartOffset, Piccy.Width - 20, EndOldDate)
         g.DrawLine(myPen, 80, EndOldDate, Piccy.Width - 20, EndOldDate)

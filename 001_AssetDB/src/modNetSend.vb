@@ -71,7 +71,7 @@ Module modNetSend
         NetSendErrorMessage = ""
 
         Select Case ErrNum
-            Case 0 ' NERR_SUCCESS
+            Case NERR_SUCCESS
                 Exit Function
             Case NERR_NameNotFound
                 NetSendErrorMessage = "Send To not found"
@@ -104,7 +104,7 @@ Module modNetSend
 
         Dim RetVal As Integer = NetSendMessage(Computer, Message)
 
-        If RetVal <> 0 Then
+        If RetVal <> NERR_SUCCESS Then
             ReportProgress(NetSendErrorMessage(RetVal), Color.Red)
         Else
             ReportProgress("Ready", Color.Green)

@@ -3,8 +3,7 @@ Imports System.Runtime.InteropServices
 Module modOpenFiles
 
     ''' <summary>
-    ''' -1 asks NetFileEnum to allocate one buffer large enough for every entry; the call passes -1
-    ''' directly.
+    ''' -1 asks NetFileEnum to allocate one buffer large enough for every entry.
     ''' </summary>
     Private Const MAX_PREFERRED_LENGTH As Integer = -1
     Private Const PERM_FILE_READ As Short = &H1 ' read permission 
@@ -121,7 +120,7 @@ Module modOpenFiles
         0, _
         3, _
         varResume, _
-        -1, _
+        MAX_PREFERRED_LENGTH, _
         intEntriesRead, _
         intTotalEntries, _
         CInt(0))
