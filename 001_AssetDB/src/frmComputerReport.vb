@@ -65,7 +65,7 @@ Public Class frmComputerReport
 
     End Function
     ' Uses html tables
-    Private Sub ComputerReport2()
+    Private Sub WriteComputerReport()
 
         Try
 
@@ -384,7 +384,7 @@ Public Class frmComputerReport
 
         Me.Cursor = Cursors.WaitCursor
 
-        ComputerReport2()
+        WriteComputerReport()
 
     End Sub
 

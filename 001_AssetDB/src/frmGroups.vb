@@ -58,7 +58,6 @@ Public Class frmGroups
         Dim DirectoryEntry As System.DirectoryServices.DirectoryEntry
         Dim Filter As System.DirectoryServices.DirectorySearcher
         Dim Result As System.DirectoryServices.SearchResult = Nothing
-        Dim Result2 As System.DirectoryServices.SearchResult = Nothing
 
         DirectoryEntry = Nothing
 

@@ -29,8 +29,8 @@ Public Class frmMemoryConfig
                 ' The total is kept in MB to match MaxCapacity below. Each step is rounded to a
                 ' whole Integer.
                 PhysicalMem_Capacity_Tot = PhysicalMem_Capacity_Tot + mo("Capacity") / 1024 / 1024
-                ListBox1.Items.Add("FormFactor: " & GetMemoryType(mo("FormFactor")))
-                ListBox1.Items.Add("TypeDetail: " & GetTypex(mo("TypeDetail")))
+                ListBox1.Items.Add("FormFactor: " & GetFormFactorName(mo("FormFactor")))
+                ListBox1.Items.Add("TypeDetail: " & GetTypeDetailName(mo("TypeDetail")))
                 ListBox1.Items.Add("-----------------------------------------")
                 ListBox1.Items.Add("")
                 Application.DoEvents()
@@ -82,7 +82,7 @@ Public Class frmMemoryConfig
     ''' <summary>
     ''' A missing FormFactor converts to 0 and reads as Unknown.
     ''' </summary>
-    Private Function GetMemoryType(ByVal x As Integer) As String
+    Private Function GetFormFactorName(ByVal x As Integer) As String
         Select Case x
             Case 0
                 Return "Unknown"
@@ -141,7 +141,7 @@ Public Class frmMemoryConfig
     ''' <summary>
     ''' Only single-flag values are named. Any combined value, such as 128 + 2, falls to Unknown.
     ''' </summary>
-    Public Function GetTypex(ByVal x As Integer) As String
+    Public Function GetTypeDetailName(ByVal x As Integer) As String
         Select Case x
             Case 1
                 Return "Reserved"
