@@ -10,16 +10,16 @@ Public Class AssetDBRemoteInstaller
             ' 1 - Listview Index
             ' 2 - Computer Name
             ' 3 - PackageName
-            Dim CommandWindow() As String
+            Dim CommandParts() As String
             ' Command() is the raw argument string split on "~". Exactly three parts are needed:
             ' list index, computer name, package name. Any other count closes the form at once.
-            CommandWindow = Split(Command(), "~")
-            If CommandWindow.Length = 3 Then
-                RemoteComputer = CommandWindow(1)
+            CommandParts = Split(Command(), "~")
+            If CommandParts.Length = 3 Then
+                RemoteComputer = CommandParts(1)
                 System.Diagnostics.EventLog.WriteEntry("AssetDB.Remote.Installer - Installation", "Remote Computer = " & RemoteComputer, EventLogEntryType.Information)
-                ListWindows = CommandWindow(0)
+                ListWindows = CommandParts(0)
                 Dim Packagename As String
-                Packagename = CommandWindow(2)
+                Packagename = CommandParts(2)
 
                 System.Diagnostics.EventLog.WriteEntry("AssetDB.Remote.Installer - Installation", "Package Name = " & Packagename, EventLogEntryType.Information)
 
@@ -71,17 +71,17 @@ Public Class AssetDBRemoteInstaller
                 End If
                 System.Diagnostics.EventLog.WriteEntry("AssetDB.Remote.Installer - Installation", "SQL Connection String = " & LoggedConnectstring, EventLogEntryType.Information)
 
-                Dim nPackage As ClassPackageDeployer
-                nPackage = New ClassPackageDeployer()
+                Dim Deployer As ClassPackageDeployer
+                Deployer = New ClassPackageDeployer()
                 ' The handler is attached before RunPackage so every progress event raised during
                 ' the run reaches ProgressReport.
-                AddHandler nPackage.Progress, AddressOf ProgressReport
+                AddHandler Deployer.Progress, AddressOf ProgressReport
 
 
-                nPackage.Computer = RemoteComputer
-                nPackage.xPackage = CreatePackage(Packagename)
+                Deployer.Computer = RemoteComputer
+                Deployer.xPackage = CreatePackage(Packagename)
                 Package.PackageName = Packagename
-                nPackage.RunPackage(Nothing)
+                Deployer.RunPackage(Nothing)
             Else
                 Me.Close()
             End If

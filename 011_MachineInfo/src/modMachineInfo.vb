@@ -1826,11 +1826,11 @@ Module modMachineInfo
         If bRemote = True Then
             If DebugMI = True Then DebugOut(Scan.Computer, "Remote Scanning Enabled")
             If CheckHostName(Scan.Computer) = False Then
-                Dim sdescription As String = "AssetDB Service"
+                Dim ServiceName As String = "AssetDB Service"
                 SaveString(Scan.Computer, RegistryHive.LocalMachine, "SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters", "ConnectString", ConnectString, Scan)
 
                 Try
-                    s = New RemoteServiceController(sdescription, Scan.Computer)
+                    s = New RemoteServiceController(ServiceName, Scan.Computer)
                     Debug.Print(s.ServiceHandle.IsInvalid)
                     If DebugMI = True Then DebugOut(Scan.Computer, "Remote scanning service is installed")
                     'if the service is already installed then we start it (if its stopped)
