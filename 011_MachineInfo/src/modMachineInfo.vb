@@ -2207,16 +2207,16 @@ RemoteServiceDone:
                                       DoubleQuoteIt(PathAndFilename) & "'," & _
                                       1 & ",'" & myinfo.FileVersion.ToString & "'," & _
                                       fInfo.Length & ",'" & _
-                                      Format(CDate(fInfo.CreationTime), "yyyy-MM-dd HH:mm:ss") & "','" & _
-                                      Format(CDate(fInfo.LastWriteTime), "yyyy-MM-dd HH:mm:ss") & "')", Computer)
+                                      Format(fInfo.CreationTime, "yyyy-MM-dd HH:mm:ss") & "','" & _
+                                      Format(fInfo.LastWriteTime, "yyyy-MM-dd HH:mm:ss") & "')", Computer)
                     Catch ex As Exception
                         SingleCommand("Insert into CheckForAdditionalFileResults (Computer, PathAndFileName, [Exists], FileVersion, Size, CreationTime, ModifyTime) VALUES ('" & _
                                       DoubleQuoteIt(Computer) & "','" & _
                                       DoubleQuoteIt(PathAndFilename) & "'," & _
                                       1 & ",'" & "0" & "'," & _
                                       fInfo.Length & ",'" & _
-                                      Format(CDate(fInfo.CreationTime), "yyyy-MM-dd HH:mm:ss") & "','" & _
-                                      Format(CDate(fInfo.LastWriteTime), "yyyy-MM-dd HH:mm:ss") & "')", Computer)
+                                      Format(fInfo.CreationTime, "yyyy-MM-dd HH:mm:ss") & "','" & _
+                                      Format(fInfo.LastWriteTime, "yyyy-MM-dd HH:mm:ss") & "')", Computer)
 
                     End Try
                 Else
@@ -2236,8 +2236,8 @@ RemoteServiceDone:
                                   DoubleQuoteIt(PathAndFilename) & "'," & _
                                   1 & ",'" & myinfo.FileVersion.ToString & "'," & _
                                   fInfo.Length & ",'" & _
-                                  Format(CDate(fInfo.CreationTime), "yyyy-MM-dd HH:mm:ss") & "','" & _
-                                  Format(CDate(fInfo.LastWriteTime), "yyyy-MM-dd HH:mm:ss") & "')", Computer)
+                                  Format(fInfo.CreationTime, "yyyy-MM-dd HH:mm:ss") & "','" & _
+                                  Format(fInfo.LastWriteTime, "yyyy-MM-dd HH:mm:ss") & "')", Computer)
                 Else
                     SingleCommand("Insert into CheckForAdditionalFileResults (Computer, PathAndFilename, [Exists]) VALUES ('" & _
                                   DoubleQuoteIt(Computer) & "','" & _
