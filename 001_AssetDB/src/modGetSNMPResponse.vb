@@ -539,12 +539,12 @@ SkipIt:
 
                 MultBy = 1
 
-                tempStr = CStr(Hex(RetValue))
+                tempStr = Hex(RetValue)
 
                 If tempStr.Length = 1 Then
-                    LongByte = "0" & CStr(Hex(RetValue)) & LongByte
+                    LongByte = "0" & Hex(RetValue) & LongByte
                 Else
-                    LongByte = CStr(Hex(RetValue)) & LongByte
+                    LongByte = Hex(RetValue) & LongByte
                 End If
 
                 RetValue = 0
@@ -553,12 +553,12 @@ SkipIt:
 
         Next i
 
-        tempStr = CStr(Hex(RetValue))
+        tempStr = Hex(RetValue)
 
         If tempStr.Length = 1 Then
-            LongByte = "0" & CStr(Hex(RetValue)) & LongByte
+            LongByte = "0" & Hex(RetValue) & LongByte
         Else
-            LongByte = CStr(Hex(RetValue)) & LongByte
+            LongByte = Hex(RetValue) & LongByte
         End If
 
         hexValue = "&H" & LongByte
@@ -638,7 +638,7 @@ SkipIt:
 
         For i = 1 To CInt(TCount)
 
-            tempString = CStr(Hex(Bytes(Position)))
+            tempString = Hex(Bytes(Position))
 
             If tempString.Length = 1 Then
                 tempReturn += "0" & tempString
@@ -717,12 +717,12 @@ SkipIt:
 
         For i As Integer = 1 To iCount
 
-            Temp = CStr(Hex(Bytes(Position)))
+            Temp = Hex(Bytes(Position))
 
             If Temp.Length = 1 Then
                 LongByte += "0" & Temp
             Else
-                LongByte += CStr(Hex(Bytes(Position)))
+                LongByte += Hex(Bytes(Position))
             End If
 
             If Position < MaxLength - 1 Then Position += 1
@@ -768,7 +768,7 @@ SkipIt:
 
         For i = 1 To CShort(i)
 
-            ReturnValue += CStr(Hex(Bytes(Position)))
+            ReturnValue += Hex(Bytes(Position))
 
             Position += 1
 
@@ -792,7 +792,7 @@ SkipIt:
 
         For i = 1 To CShort(i)
 
-            ReturnValue += CStr(Hex(Bytes(Position)))
+            ReturnValue += Hex(Bytes(Position))
 
             Position += 1
 
@@ -907,7 +907,7 @@ SkipIt:
 
         If TestBit(Bytes(Position), 7) Then
 
-            TLength = CInt(Hex(Bytes(Position)).ToString.Substring(1))
+            TLength = CInt(Hex(Bytes(Position)).Substring(1))
 
             Position += 1
 
@@ -915,7 +915,7 @@ SkipIt:
 
             For iCount = 1 To TLength
 
-                ret += CStr(Hex(Bytes(Position)))
+                ret += Hex(Bytes(Position))
 
                 Position += 1
 
