@@ -68,8 +68,8 @@ Public Class frmPingGraph
         Dim g As Graphics = Graphics.FromImage(img)
 
         Dim red As Double
-        Dim green As Double
         Dim blue As Double
+        Dim green As Double
 
         Dim i As Integer
         Dim PingGraphMax As Double
@@ -98,29 +98,27 @@ Public Class frmPingGraph
         ' a 200 px box the step is 2.55.
         jJ = 255 / piccy.Height * 2
         red = 255
-        blue = 0
-
         green = 0
+
+        blue = 0
 
         myPen = New System.Drawing.Pen(System.Drawing.Color.Black, 1) 'does not actually draw anything
         'Draw top half of graph, red to yellow
         For i = 0 To Int(piccy.Height / 2)
-            ' FromArgb takes red, green, blue in that order, so the variable blue drives the green
-            ' channel here. With red fixed at 255 and blue rising, the top rows go from red to
-            ' yellow.
-            myPen.Color = System.Drawing.Color.FromArgb(red, blue, green)
+            ' With red fixed at 255 and green rising, the top rows go from red to yellow.
+            myPen.Color = System.Drawing.Color.FromArgb(red, green, blue)
             g.DrawLine(myPen, 0, i, piccy.Width, i)
 
-            blue = blue + jJ
+            green = green + jJ
         Next
 
         'Draw bottom half of graph, yellow to green
         For hh = Int(piccy.Height / 2) To piccy.Height
-            ' The clamps are needed because each half loop runs Height/2 + 1 rows. At 200 px, blue
+            ' The clamps are needed because each half loop runs Height/2 + 1 rows. At 200 px, green
             ' ends at 257.55, and FromArgb rejects values above 255.
             If red < 0 Then red = 0
-            If blue > 255 Then blue = 255
-            myPen.Color = System.Drawing.Color.FromArgb(red, blue, green)
+            If green > 255 Then green = 255
+            myPen.Color = System.Drawing.Color.FromArgb(red, green, blue)
             g.DrawLine(myPen, 0, hh, piccy.Width, hh)
 
             red = red - jJ
