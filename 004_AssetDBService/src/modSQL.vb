@@ -19,7 +19,7 @@ Module modSQL
 
         Dim Cn As SqlConnection
         Dim DataReader As SqlDataReader
-        Dim cmdNewInsert As SqlCommand
+        Dim cmdSQL As SqlCommand
 
         ' Pings and test-opens the server first, so an unreachable server returns at once instead
         ' of entering the retry loop.
@@ -49,12 +49,12 @@ Module modSQL
 
             End Try
 
-            cmdNewInsert = New SqlClient.SqlCommand(SQL, Cn)
+            cmdSQL = New SqlClient.SqlCommand(SQL, Cn)
 
             Try
                 ' CloseConnection ties the connection to the reader, so closing the reader also
                 ' closes Cn.
-                DataReader = cmdNewInsert.ExecuteReader(CommandBehavior.CloseConnection)
+                DataReader = cmdSQL.ExecuteReader(CommandBehavior.CloseConnection)
 
                 If SafeDataReader(DataReader) Then
                     DataReader.Read()
@@ -105,8 +105,8 @@ Module modSQL
                 Cn.Dispose()
             End If
             Cn = Nothing
-            If cmdNewInsert IsNot Nothing Then
-                cmdNewInsert.Dispose()
+            If cmdSQL IsNot Nothing Then
+                cmdSQL.Dispose()
             End If
 
         Catch ex As Exception
@@ -199,7 +199,7 @@ Module modSQL
             Exit Sub
         End If
 
-        Dim cmdNewInsert As SqlCommand
+        Dim cmdSQL As SqlCommand
         Dim Cn As New SqlConnection
 
         Try
@@ -209,7 +209,7 @@ Module modSQL
             If SQL.Length = 0 Then Exit Sub
 
             Do
-                cmdNewInsert = Nothing
+                cmdSQL = Nothing
 
                 Try
 
@@ -243,10 +243,10 @@ Module modSQL
                         Cn.Open()
                     Loop
 
-                    cmdNewInsert = New SqlCommand(SQL, Cn)
-                    cmdNewInsert.CommandType = CommandType.Text
+                    cmdSQL = New SqlCommand(SQL, Cn)
+                    cmdSQL.CommandType = CommandType.Text
                     For i As Integer = 0 To Values.Length - 1
-                        cmdNewInsert.Parameters.AddWithValue("@p" & i, Values(i))
+                        cmdSQL.Parameters.AddWithValue("@p" & i, Values(i))
                     Next
 
                     If Cn.State <> ConnectionState.Open Then
@@ -255,8 +255,8 @@ Module modSQL
                         Loop
                     End If
 
-                    cmdNewInsert.ExecuteNonQuery()
-                    cmdNewInsert.Dispose()
+                    cmdSQL.ExecuteNonQuery()
+                    cmdSQL.Dispose()
 
                     Exit Sub
 
@@ -314,10 +314,10 @@ Module modSQL
                         Cn.Dispose()
                     End If
                     Cn = Nothing
-                    If cmdNewInsert IsNot Nothing Then
-                        cmdNewInsert.Dispose()
+                    If cmdSQL IsNot Nothing Then
+                        cmdSQL.Dispose()
                     End If
-                    cmdNewInsert = Nothing
+                    cmdSQL = Nothing
 
                 End Try
             Loop
@@ -519,7 +519,7 @@ Module modSQL
     Function GetSQLDataReader(ByVal SQL As String) As SqlDataReader
 
         Dim DataReader As SqlDataReader = Nothing
-        Dim cmdNewInsert As SqlCommand
+        Dim cmdSQL As SqlCommand
 
         Do
 
@@ -534,11 +534,11 @@ Module modSQL
             Catch e As Exception
             End Try
 
-            cmdNewInsert = New Data.SqlClient.SqlCommand(SQL, Cn)
+            cmdSQL = New Data.SqlClient.SqlCommand(SQL, Cn)
 
             Try
 
-                DataReader = cmdNewInsert.ExecuteReader(CommandBehavior.CloseConnection)
+                DataReader = cmdSQL.ExecuteReader(CommandBehavior.CloseConnection)
 
             Catch ex As Exception
                 'Die gracefully

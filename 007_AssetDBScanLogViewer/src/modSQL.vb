@@ -115,7 +115,7 @@ TryConnect:
 
 
   Public Sub RSTAsset(ByVal SQLSelect As String)
-    Dim strSQLComm As SqlClient.SqlCommand
+    Dim SQLComm As SqlClient.SqlCommand
 
     Try
       If myDataReader IsNot Nothing AndAlso myDataReader.IsClosed = False Then myDataReader.Close()
@@ -128,7 +128,7 @@ TryConnect:
 
     Try : oSQLConn.Open() : Catch ex As  Exception : End Try
 
-    strSQLComm = New SqlClient.SqlCommand(SQLSelect, oSQLConn)
+    SQLComm = New SqlClient.SqlCommand(SQLSelect, oSQLConn)
 
 
     Try
@@ -139,7 +139,7 @@ TryConnect:
     Try
       ' The result is left in the module-level myDataReader for callers, and closing that reader
       ' also closes oSQLConn.
-      myDataReader = strSQLComm.ExecuteReader(CommandBehavior.CloseConnection)
+      myDataReader = SQLComm.ExecuteReader(CommandBehavior.CloseConnection)
     Catch ex As Exception
     End Try
 
@@ -170,7 +170,7 @@ TryConnect:
     ' attempt.
     Do
 
-      Dim strSQLComm As System.Data.SqlClient.SqlCommand = Nothing
+      Dim SQLComm As System.Data.SqlClient.SqlCommand = Nothing
       CommandConn = New System.Data.SqlClient.SqlConnection(ConnectString)
 
       Try
@@ -186,8 +186,8 @@ TryConnect:
         Loop
 
 
-        strSQLComm = New SqlClient.SqlCommand(SQL, CommandConn)
-        strSQLComm.CommandType = CommandType.Text
+        SQLComm = New SqlClient.SqlCommand(SQL, CommandConn)
+        SQLComm.CommandType = CommandType.Text
 
         If CommandConn.State <> ConnectionState.Open Then
           CommandConn.Open()
@@ -195,9 +195,9 @@ TryConnect:
           End While
         End If
 
-        strSQLComm.ExecuteNonQuery()
+        SQLComm.ExecuteNonQuery()
 
-        strSQLComm.Dispose()
+        SQLComm.Dispose()
         ' Leaving here still runs Finally, so the connection is released on success too.
         Exit Do
 
@@ -239,8 +239,8 @@ TryConnect:
         End If
         CommandConn = Nothing
 
-        If strSQLComm IsNot Nothing Then strSQLComm.Dispose()
-        strSQLComm = Nothing
+        If SQLComm IsNot Nothing Then SQLComm.Dispose()
+        SQLComm = Nothing
 
       End Try
 TryCommandAgain:

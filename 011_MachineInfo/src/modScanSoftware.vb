@@ -249,11 +249,11 @@ Module modScanSoftware
                     X = RegEnumKeyW(Count, h, sb, sb.Capacity)
                     AddProgress(Scan, GroupCount)
                     h += 1
-                    Dim strSoftware As SoftwareEntryType
-                    strSoftware = GetSoftwareEntryx32(Scan.IPAddress, HKEY_LOCAL_MACHINE, "Software\Microsoft\Windows\CurrentVersion\Uninstall\" + sb.ToString, "UninstallString")
+                    Dim SoftwareEntry As SoftwareEntryType
+                    SoftwareEntry = GetSoftwareEntryx32(Scan.IPAddress, HKEY_LOCAL_MACHINE, "Software\Microsoft\Windows\CurrentVersion\Uninstall\" + sb.ToString, "UninstallString")
 
-                    If Not strSoftware.UninstallString Is Nothing Then
-                        InstalledSoftware.Add(strSoftware)
+                    If Not SoftwareEntry.UninstallString Is Nothing Then
+                        InstalledSoftware.Add(SoftwareEntry)
                     End If
                 End While
             End If
@@ -271,10 +271,10 @@ Module modScanSoftware
                     X = RegEnumKeyW(Count, h, sb2, sb2.Capacity)
                     AddProgress(Scan, GroupCount)
                     h += 1
-                    Dim strSoftware As SoftwareEntryType
-                    strSoftware = GetSoftwareEntryx64(Scan.IPAddress, HKEY_LOCAL_MACHINE, "Software\Microsoft\Windows\CurrentVersion\Uninstall\" + sb2.ToString, "UninstallString")
-                    If Not strSoftware.UninstallString Is Nothing Then
-                        InstalledSoftware.Add(strSoftware)
+                    Dim SoftwareEntry As SoftwareEntryType
+                    SoftwareEntry = GetSoftwareEntryx64(Scan.IPAddress, HKEY_LOCAL_MACHINE, "Software\Microsoft\Windows\CurrentVersion\Uninstall\" + sb2.ToString, "UninstallString")
+                    If Not SoftwareEntry.UninstallString Is Nothing Then
+                        InstalledSoftware.Add(SoftwareEntry)
                     End If
                 End While
             End If
