@@ -223,10 +223,6 @@ TryConnect:
             GoTo TryCommandAgain
           Case "ExecuteNonQuery requires an open and available Connection. The connection's current state is closed."
             GoTo TryCommandAgain
-          Case "A transport-level error has occurred during connection clean-up. (provider: TCP Provider, error: 0 - The specified network name is no longer available.)Timeout expired.  The timeout period elapsed prior to completion of the operation or the server is not responding."
-            Throw
-          Case "Timeout expired.  The timeout period elapsed prior to completion of the operation or the server is not responding."
-            Throw
           Case Else
             Throw
         End Select
