@@ -202,7 +202,6 @@ Module modDriveGraph
         g.DrawLine(myPen, 80, EndOldDate, Piccy.Width - 20, EndOldDate)
 
         '2nd GRAPH---------------------------------------------------------------------
-        If MinSpace = MaxSpace Then MinSpace = 0
         Rate = GraphHeight / (MaxSpace - MinSpace)
         For i = 0 To UBound(GraphEntry) - 1
             'work out left side of graph and right side
