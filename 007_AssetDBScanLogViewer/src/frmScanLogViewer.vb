@@ -249,7 +249,6 @@ Public Class frmScanLogViewer
                 End If
             End If
         Next
-        Busy = False
 
         Exit Function
 

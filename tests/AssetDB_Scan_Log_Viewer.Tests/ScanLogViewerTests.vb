@@ -70,4 +70,22 @@ Public Class ScanLogViewerTests
         Form.Close()
     End Sub
 
+    ' Rows added after the first load all reach the list on a reload that the timer ticks through.
+    <Fact>
+    Public Sub ReloadShowsEveryNewRowWhileTheTimerTicks()
+        AddRow("Scan", "The network path was not found.", "first")
+        Dim Form As New Global.AssetDB_Scan_Log_Viewer.frmScanLogViewer
+        Form.Show()
+        For i As Integer = 1 To 30
+            AddRow("Scan", "The network path was not found.", "row " & i)
+        Next
+        Dim Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        CType(GetType(Global.AssetDB_Scan_Log_Viewer.frmScanLogViewer).GetProperty("Timer1", Flags).GetValue(Form), Timer).Interval = 1
+
+        GetType(Global.AssetDB_Scan_Log_Viewer.frmScanLogViewer).GetMethod("GetSQLEntries", Flags).Invoke(Form, Nothing)
+
+        Assert.Equal(31, OurItems(Form).Length)
+        Form.Close()
+    End Sub
+
 End Class
