@@ -387,7 +387,7 @@ Module modScanSoftware
                     If LCase(Left(mSoft.UninstallString, 7)) = "msiexec" Then  ' it is hopefully an MSI File
                         Pos = InStr(mSoft.UninstallString, "{") - 1
                         QSoft = ""
-                        QSoft = mSoft.UninstallString.Substring(Pos, mSoft.UninstallString.Length - Pos)
+                        If Pos >= 0 Then QSoft = mSoft.UninstallString.Substring(Pos, mSoft.UninstallString.Length - Pos)
 
                         If Scan.Computer.Length > 0 Then
                             'Perform a single SQL Command to the MACHINEINFO database
