@@ -260,6 +260,7 @@ Module modScanSoftware
         Catch ex As Exception
         Finally
             RegCloseKey(Count)
+            RegCloseKey(Index)
         End Try
         h = 0
         Try
@@ -281,6 +282,7 @@ Module modScanSoftware
         Catch ex As Exception
         Finally
             RegCloseKey(Count)
+            RegCloseKey(Index)
         End Try
 
 
@@ -925,6 +927,7 @@ NextName2:
         Catch ex As Exception
         Finally
             RegCloseKey(Cnt)
+            RegCloseKey(Index)
         End Try
 
         Return Soft
@@ -1009,6 +1012,7 @@ NextName2:
         Catch ex As Exception
         Finally
             RegCloseKey(Cnt)
+            RegCloseKey(Index)
         End Try
 
         Return Soft
