@@ -1468,10 +1468,13 @@ Module modMachineInfo
                     Exit Sub
                 Catch
                     ReportScanError(Scan.Computer, Scan.IPAddress, "Error Retrieving WMI Service Details", Err.LastDllError, "", Scan)
+                    Throw
                 Finally
                     If Not objItem Is Nothing Then objItem.Dispose()
                     If Not WMIServices Is Nothing Then WMIServices.Dispose()
                 End Try
+            Else
+                Throw New Exception("No WMI access")
             End If
 
         Catch ex As Exception
