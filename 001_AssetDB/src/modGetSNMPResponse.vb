@@ -43,6 +43,7 @@ Module modGetSNMPResponse
         Dim ReturnValue As New SNMPWalkResult
         Dim i As Integer
         Dim b As Byte
+        Dim BindTries As Integer
 
         If Community Is Nothing Then Return Nothing
 
@@ -55,6 +56,7 @@ Module modGetSNMPResponse
             OIDValue = CLng(Temp)
 
             If OIDValue > 127 Then ExtrasCount += 1
+            If OIDValue > 16383 Then ExtrasCount += 1
 
         Next
 
@@ -98,6 +100,8 @@ Module modGetSNMPResponse
                     UDP = New Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Dgram, Net.Sockets.ProtocolType.Udp)
                 End If
 
+                BindTries += 1
+                If BindTries = 10 Then Return ReturnValue
                 GoTo SkipIt
 
             End Try
@@ -227,6 +231,7 @@ SkipIt:
 
             Dim IPRemoteT As Net.EndPoint = IPRemote
 
+            UDP.ReceiveTimeout = 5000
             UDP.ReceiveFrom(RecvBytes, 0, RecvBytes.Length, 0, IPRemoteT)
 
             IPRemote = DirectCast(IPRemoteT, Net.IPEndPoint)
@@ -443,8 +448,8 @@ SkipIt:
 
                 If Position < MaxLength - 1 Then
                     Position += 1
-                    OidIndex += 1
                 End If
+                OidIndex += 1
 
             Else
 
@@ -452,7 +457,7 @@ SkipIt:
 
                     strTemp = ""
 
-                    Do While TestBit(Bytes(Position), 7)
+                    Do While TestBit(Bytes(Position), 7) AndAlso OidIndex < OidLength + 1
 
                         For Extras As Integer = 6 To 0 Step -1
                             If TestBit(Bytes(Position), Extras) Then
@@ -465,8 +470,8 @@ SkipIt:
 
                         If Position < MaxLength - 1 Then
                             Position += 1
-                            OidIndex += 1
                         End If
+                        OidIndex += 1
 
                     Loop
 
@@ -481,8 +486,8 @@ SkipIt:
 
                     If Position < MaxLength - 1 Then
                         Position += 1
-                        OidIndex += 1
                     End If
+                    OidIndex += 1
 
                     Temp += CStr(ConvertStringToBinary(strTemp))
 
@@ -494,8 +499,8 @@ SkipIt:
 
                     If Position < MaxLength - 1 Then
                         Position += 1
-                        OidIndex += 1
                     End If
+                    OidIndex += 1
 
                 End If
 

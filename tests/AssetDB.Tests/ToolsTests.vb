@@ -110,6 +110,30 @@ Public Class ToolsTests
         Assert.Equal("myhost", Result.ReturnValue)
     End Sub
 
+    ' The same reply whose declared length ends inside its OID is decoded as far as it goes, and the decoding ends.
+    <Fact>
+    Public Sub SnmpReplyCutShortInItsOidEnds()
+        Dim Packet As Byte() = {&H30, &H1E, 2, 1, 0, 4, 6, 112, 117, 98, 108, 105, 99, &HA2, &H20, 2, 2, &H6C, &H5E, 2, 1, 0, 2, 1, 0,
+                                &H30, &H14, &H30, &H12, 6, 8, &H2B, 6, 1, 2, 1, 1, 5, 0, 4, 6, 109, 121, 104, 111, 115, 116}
+        Array.Resize(Packet, 4097)
+
+        Dim Parse As Task(Of SNMPWalkResult) = Task.Run(Function() ParseSNMPPacket(Packet))
+
+        Assert.True(Parse.Wait(5000))
+        Assert.StartsWith("1.3.6", Parse.Result.ReturnOID)
+    End Sub
+
+    ' A computer with no IP address recorded, asked first, gets an empty answer instead of a query that never ends.
+    <Fact>
+    Public Sub SnmpQueryWithoutAnAddressEnds()
+        GetType(SNMPWalkResult).Assembly.GetType("AssetDB.modGetSNMPResponse").GetField("LocalIP", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+
+        Dim Ask As Task(Of String) = Task.Run(Function() GetSNMPContact("", "public"))
+
+        Assert.True(Ask.Wait(10000))
+        Assert.True(String.IsNullOrEmpty(Ask.Result))
+    End Sub
+
     ' Debian's snmpd on 127.0.0.5 answers a request whose community is 8 characters long.
     <Fact>
     Public Sub SnmpAgentAnswersACommunityOfEightCharacters()
@@ -120,7 +144,7 @@ Public Class ToolsTests
                 Dim Contact As String = ""
                 Dim Until As Date = Now.AddSeconds(10)
                 Do While Contact = "" And Now < Until
-                    ' A request the agent drops is waited on for good, so each try runs on a thread of its own.
+                    ' A request the agent drops is waited on for five seconds, so each try runs on a thread of its own.
                     Dim Ask As Task(Of String) = Task.Run(Function() GetSNMPContact("127.0.0.5", "v3secret"))
                     If Not Ask.Wait(3000) Then Exit Do
                     Contact = Ask.Result
@@ -128,6 +152,14 @@ Public Class ToolsTests
 
                 Assert.Equal("admin@example.test", Contact)
                 Assert.Equal("Lab 1", GetSNMPLocation("127.0.0.5", "v3secret"))
+                ' A sub-identifier over 16383 takes three bytes; the agent answers a Get Next past it with ifNumber.
+                Dim Beyond As Task(Of SNMPWalkResult) = Task.Run(Function() GetSNMPResponse("127.0.0.5", "v3secret", ".1.3.6.1.2.1.1.16384.0", True))
+                Assert.True(Beyond.Wait(15000))
+                Assert.Equal("1.3.6.1.2.1.2.1.0", Beyond.Result.ReturnOID)
+                ' The agent drops a request with a community it doesn't know, and the query gives up with no answer.
+                Dim Dropped As Task(Of String) = Task.Run(Function() GetSNMPContact("127.0.0.5", "unknown"))
+                Assert.True(Dropped.Wait(15000))
+                Assert.True(String.IsNullOrEmpty(Dropped.Result))
             Finally
                 Agent.Kill()
             End Try
