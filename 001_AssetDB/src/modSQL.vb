@@ -491,8 +491,8 @@ Try_again:
 
     End Function
     ''' <summary>
-    ''' Runs a command on a connection the caller already opened and still owns. This routine never
-    ''' opens or closes SQLConn, and errors are only logged, never returned.
+    ''' Runs a command on a connection the caller opened and still owns. This routine opens SQLConn
+    ''' again when it has closed but never closes it, and errors are only logged, never returned.
     ''' </summary>
     Public Sub SingleCommandOpen(ByVal SQL As String, ByVal SQLConn As SqlClient.SqlConnection)
         If DebugLogOn = True Then
@@ -505,6 +505,7 @@ SingleCommand22:
 
         Try
 
+            If SQLConn.State = ConnectionState.Closed Then SQLConn.Open()
             oSQLCommand = New SqlCommand(SQL, SQLConn)
             oSQLCommand.ExecuteNonQuery()
             oSQLCommand.Dispose()

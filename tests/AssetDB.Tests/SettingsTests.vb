@@ -68,4 +68,18 @@ Public Class SettingsTests
         Assert.Equal("", GetSQLField("Select FileSize from ClientFiles where Filename = '" & Name & "'"))
     End Sub
 
+    ' A batch of the licence install counts handed a connection that has closed opens it again and runs.
+    <Fact>
+    Public Sub CommandOnAClosedConnectionRuns()
+        SingleCommand("Delete from SoftwareList where SoftwareName = 'Closed Conn'")
+        SingleCommand("Insert into SoftwareList (SoftwareName, SoftwareVersion, Approval, Licenced, LicenceCount, ShowInReport, InstallCount) values ('Closed Conn', '', 0, 0, 0, 1, 0)")
+
+        Using Conn As New SqlClient.SqlConnection(ConnectString)
+            Dim Run As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() SingleCommandOpen("Update SoftwareList SET InstallCount = 7 where SoftwareName = 'Closed Conn'", Conn))
+            Assert.True(Run.Wait(10000))
+        End Using
+
+        Assert.Equal("7", GetSQLField("Select InstallCount from SoftwareList where SoftwareName = 'Closed Conn'"))
+    End Sub
+
 End Class
