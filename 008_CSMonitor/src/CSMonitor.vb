@@ -129,18 +129,20 @@ Public Class CSMonitor
 
         On Error GoTo ErrorHandler
 
-        ' The whole drop file is appended to the queue and then deleted, so each name it held is
-        ' queued once per drop.
+        ' The whole drop file is read and deleted, and only then appended to the queue, so each
+        ' name it held is queued once per drop.
         If File.Exists(FilePath) Then
+            Dim Names As New ArrayList
             Dim sr As StreamReader
             sr = New StreamReader(FilePath)
             While Not sr.EndOfStream
-                xArr.Add(sr.ReadLine())
+                Names.Add(sr.ReadLine())
             End While
             sr.Close()
             sr.Dispose()
             sr = Nothing
             File.Delete(FilePath)
+            xArr.AddRange(Names)
         End If
 
 

@@ -20,6 +20,21 @@ Public Class CSMonitorTests
 
         Assert.False(File.Exists(DropFile))
         Assert.Equal({"PC2", "PC3"}, Queue.Cast(Of String)().ToArray())
+
+        ' A drop file that can't be deleted (immutable here) queues nothing on each tick, and its names once when it goes.
+        File.WriteAllLines(DropFile, {"PC4", "PC5", "PC6"})
+        Queue.Clear()
+        Process.Start("chattr", "+i " & DropFile).WaitForExit()
+        Try
+            GetType(Global.CSMonitor.CSMonitor).GetMethod("TimerTick", Flags).Invoke(Monitor, {Nothing, Nothing})
+            GetType(Global.CSMonitor.CSMonitor).GetMethod("TimerTick", Flags).Invoke(Monitor, {Nothing, Nothing})
+            Assert.True(File.Exists(DropFile))
+            Assert.Empty(Queue)
+        Finally
+            Process.Start("chattr", "-i " & DropFile).WaitForExit()
+        End Try
+        GetType(Global.CSMonitor.CSMonitor).GetMethod("TimerTick", Flags).Invoke(Monitor, {Nothing, Nothing})
+        Assert.Equal({"PC5", "PC6"}, Queue.Cast(Of String)().ToArray())
     End Sub
 
 End Class
