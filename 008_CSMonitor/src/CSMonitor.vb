@@ -179,9 +179,10 @@ ErrorHandler:
 
         Dim StartInfo As New ProcessStartInfo()
         StartInfo.CreateNoWindow = True
-        ' Arguments are comma separated, e.g. "0,PC01,<connect string>,,0", which is why names
-        ' with commas, quotes or spaces are rejected.
-        StartInfo.Arguments = ListWindow & "," & Computer & "," & SQLConnectString & ",," & 0
+        ' The computer name alone, so MachineInfo reads the same registry settings as this service
+        ' and no password is on its command line. MachineInfo splits it on commas, which is why
+        ' names with commas, quotes or spaces are rejected.
+        StartInfo.Arguments = Computer
         StartInfo.FileName = "MachineInfo.exe"
         StartInfo.WindowStyle = ProcessWindowStyle.Hidden
         ' MachineInfo.exe is started from the directory of the service executable.
