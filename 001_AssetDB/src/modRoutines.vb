@@ -378,7 +378,11 @@ DeletePrinterError:
         ' SetPassword takes effect at once.
         Password.SetInfo()
         Formx.Cursor = Cursors.Default
-        ReportProgress("Ready", Color.Green)
+        If Err.Number <> 0 Then
+            ReportProgress("Error resetting password : " & Err.Description, Color.Red)
+        Else
+            ReportProgress("Ready", Color.Green)
+        End If
     End Sub
 
     Public Sub EnableAccount(ByVal LoginName As String)
@@ -402,7 +406,11 @@ DeletePrinterError:
         account.AccountDisabled = False
         account.SetInfo()
         Formx.Cursor = Cursors.Default
-        ReportProgress("Ready", Color.Green)
+        If Err.Number <> 0 Then
+            ReportProgress("Error enabling account : " & Err.Description, Color.Red)
+        Else
+            ReportProgress("Ready", Color.Green)
+        End If
 
     End Sub
 
@@ -2026,12 +2034,16 @@ DoneLookup:
         Else
             DBCS = ""
         End If
-        ' Only IsAccountLocked is changed, and SetInfo writes it back. Errors are not reported,
-        ' and the status returns to "Ready" either way.
+        ' Only IsAccountLocked is changed, and SetInfo writes it back. A failure shows in red in
+        ' the status line.
         user = GetObject("WinNT://" & DBCS & "/" & binny)
         user.IsAccountLocked = False
         user.SetInfo()
-        ReportProgress("Ready", Color.Green)
+        If Err.Number <> 0 Then
+            ReportProgress("Error unlocking account : " & Err.Description, Color.Red)
+        Else
+            ReportProgress("Ready", Color.Green)
+        End If
         Formx.Cursor = Cursors.Default
 
     End Sub
@@ -2053,6 +2065,8 @@ DoneLookup:
             'Setting the bindto space domain
             If vPos <> "0" Then
                 vPos = Microsoft.VisualBasic.Left(LoginName, vPos - 1)
+            Else
+                vPos = ""
             End If
 
             User = New DirectoryEntry("LDAP://" & vPos)

@@ -169,6 +169,19 @@ Public Class MainWindowTests
         Assert.Equal(2, LV.Items.Count)
     End Sub
 
+    ' Enable and Unlock of an account that can't be bound (no directory here) say so in red instead of "Ready".
+    <Fact>
+    Public Sub AccountActionsThatFailSaySo()
+        Window.Show()
+        Window.lblLoginName.Text = "CORP\walpha"
+        For Each Action As ToolStripMenuItem In {Window.mnuEnableAccount, Window.mnuUnlockAccount}
+            Window.ToolStripStatusLabel1.Text = ""
+            Action.PerformClick()
+            Assert.StartsWith("Error", Window.ToolStripStatusLabel1.Text)
+            Assert.Equal(Color.Red, Window.ToolStripStatusLabel1.ForeColor)
+        Next
+    End Sub
+
     ' A command saved in the command editor reaches the Tools menu item of the same number.
     <Fact>
     Public Sub ToolCommandIsReadBackAsSaved()
