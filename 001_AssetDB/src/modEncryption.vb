@@ -35,8 +35,9 @@ Module modEncryption
         ' Read the protected data from the current user's registry
         Dim RegKey As RegistryKey = RemoteRegistryKey.OpenRemoteBaseKey(RegistryHive.CurrentUser, "").OpenSubKey(SubKey, False)
         If RegKey IsNot Nothing Then
-            ProtectedBytes = DirectCast(RegKey.GetValue(Key, ""), Byte())
+            ProtectedBytes = TryCast(RegKey.GetValue(Key), Byte())
         End If
+        If ProtectedBytes Is Nothing Then Return Result
 
         PlainBytes = Unprotect(ProtectedBytes)
 

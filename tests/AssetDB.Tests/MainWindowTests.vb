@@ -203,6 +203,25 @@ Public Class MainWindowTests
         Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB").SetValue("Tool10Enabled", "0")
     End Sub
 
+    ' A run-as tool with no password stored shows an empty password, not the one of the tool shown before.
+    <Fact>
+    Public Sub RunAsToolWithoutAPasswordShowsNone()
+        Dim Key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB")
+        Key.SetValue("Tool9Program", "ls")
+        Key.SetValue("Tool9RunAs", "True")
+        Key.DeleteValue("Tool9Password", False)
+        Dim Editor As New frmEditCommands
+        Editor.Show()
+        Editor.txtPassword.Text = "shown before"
+
+        Editor.lvwCommands.Items.Cast(Of ListViewItem).First(Function(Item) Item.Text = "9").Selected = True
+
+        Assert.True(Editor.chkRunAsUser.Checked)
+        Assert.Equal("", Editor.txtPassword.Text)
+        Editor.Close()
+        Key.SetValue("Tool9RunAs", "False")
+    End Sub
+
     ' Six 0xFF bytes and the MAC sixteen times, sent to the subnet's broadcast address on port 6300.
     <Fact>
     Public Sub MagicPacketGoesToTheBroadcastAddress()
