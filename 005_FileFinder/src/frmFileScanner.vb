@@ -43,6 +43,8 @@ Public Class frmFileScanner
         ' Process the events in the queue
         System.Windows.Forms.Application.DoEvents()
         TreeView1.Nodes.Clear()
+        ' Both reports are written to %TEMP%\CSAssetDB, made here when it is missing.
+        Directory.CreateDirectory(Environment.GetEnvironmentVariable("TEMP") & "\CSAssetDB")
 
         If UseExcel Then
             ' The use excel has been selected.

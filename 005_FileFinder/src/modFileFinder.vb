@@ -89,7 +89,7 @@ Module modFileFinder
         Next I
 
         ' Only the outermost call gets here with First True, after every subfolder has been
-        ' walked. Excel is saved and closed exactly once per scan.
+        ' walked. Excel is saved and closed, or shown, exactly once per scan.
         If First Then
             'Reset for next run
             Running = False
@@ -97,10 +97,11 @@ Module modFileFinder
             TreeView.Invoke(New Action(Of TreeView, String)(AddressOf SetStatus), TreeView, "Complete")
 
             oXL.displayalerts = False
-            ' Saves to %TEMP%\CSAssetDB\<SaveFileName>.xls. The CSAssetDB folder must already
-            ' exist.
+            ' Saves to %TEMP%\CSAssetDB\<SaveFileName>.xls. A workbook that can't be saved is
+            ' shown in Excel instead of being closed.
+            Err.Clear()
             oBook.SaveAs((Environment.GetEnvironmentVariable("TEMP") + "\CSAssetDB\" + SaveFileName + ".xls"))
-            oXL.Quit()
+            If Err.Number = 0 Then oXL.Quit() Else oXL.Visible = True
 
             oXL = Nothing
             oBook = Nothing

@@ -39,6 +39,8 @@ Public Class FileFinderTests
     <Fact>
     Public Sub SearchFindsTheMatchesAtTheTopAndBelowAndWritesOneReportRowEach()
         Dim Root As String = MakeFolder()
+        ' The first search on this machine: the reports' folder is not there yet.
+        Directory.Delete(Path.Combine(Environment.GetEnvironmentVariable("TEMP"), "CSAssetDB"), True)
         Dim Form = Search(Root, False)
 
         Dim Tree As TreeView = CType(Form.Controls.Find("TreeView1", True)(0), TreeView)
@@ -68,6 +70,24 @@ Public Class FileFinderTests
         Assert.StartsWith("<tr><td>Directory Name</td><td>FileName</td><td>Size</td>", Rows(0))
         Assert.StartsWith("<tr><td>" & Root & "</td><td>top.txt</td><td>1</td>", Rows(1))
         Assert.StartsWith("<tr><td>" & Path.Combine(Root, "sub", "deep") & "</td><td>low.doc</td><td>1</td>", Rows(2))
+        Form.Close()
+
+        ' A workbook that can't be saved (its file immutable here) is shown in Excel instead of being lost with it.
+        Dim Shown As String() = Directory.GetFiles(Environment.GetEnvironmentVariable("TEMP"), "Excel-*.csv")
+        Process.Start("chattr", "+i " & Book).WaitForExit()
+        Dim NewlyShown As String() = {}
+        Try
+            Form = Search(Root, True)
+            Until = Now.AddSeconds(10)
+            While NewlyShown.Length = 0 AndAlso Now < Until
+                Application.DoEvents()
+                NewlyShown = Directory.GetFiles(Environment.GetEnvironmentVariable("TEMP"), "Excel-*.csv").Except(Shown).ToArray
+            End While
+        Finally
+            Process.Start("chattr", "-i " & Book).WaitForExit()
+        End Try
+        Assert.Single(NewlyShown)
+        Assert.Contains("top.txt", File.ReadAllText(NewlyShown(0)))
         Form.Close()
     End Sub
 
