@@ -850,6 +850,9 @@ Nextone2:
         oSF.WriteLine("<tr><td align=""left"" colspan=""6""><b>" & CStr(cnt3) & " Entries (" & CStr(icount2) & " Listed)</b></td></tr></table></body></html>" & vbCrLf)
 
         oSF.Close()
+        ' The workbook is not kept, so Excel is closed without a prompt.
+        objWord.displayalerts = False
+        objWord.Quit()
 
         sFileName3 = sPath & "\ReportSoftware.html"
         System.Diagnostics.Process.Start(sFileName3)
