@@ -23,8 +23,9 @@ Public Class CSMonitorTests
         GetType(Global.CSMonitor.CSMonitor).GetField("xArr", Flags).SetValue(Monitor, Queue)
         GetType(Global.CSMonitor.CSMonitor).GetField("MaxSimultaneousScans", Flags).SetValue(Monitor, 10)
         GetType(Global.CSMonitor.CSMonitor).GetField("SQLConnectString", Flags).SetValue(Monitor, "Data Source=127.0.0.1;Initial Catalog=CompulsionAsset;User Id=sa;Password=AssetDB1!;")
+        Dim Tick As MethodInfo = GetType(Global.CSMonitor.CSMonitor).GetMethod("TimerTick", Flags)
 
-        GetType(Global.CSMonitor.CSMonitor).GetMethod("TimerTick", Flags).Invoke(Monitor, {Nothing, Nothing})
+        Tick.Invoke(Monitor, {Nothing, Nothing})
 
         Assert.False(File.Exists(DropFile))
         Assert.Equal({"PC2", "PC3"}, Queue.Cast(Of String)().ToArray())
@@ -40,14 +41,14 @@ Public Class CSMonitorTests
         Queue.Clear()
         Process.Start("chattr", "+i " & DropFile).WaitForExit()
         Try
-            GetType(Global.CSMonitor.CSMonitor).GetMethod("TimerTick", Flags).Invoke(Monitor, {Nothing, Nothing})
-            GetType(Global.CSMonitor.CSMonitor).GetMethod("TimerTick", Flags).Invoke(Monitor, {Nothing, Nothing})
+            Tick.Invoke(Monitor, {Nothing, Nothing})
+            Tick.Invoke(Monitor, {Nothing, Nothing})
             Assert.True(File.Exists(DropFile))
             Assert.Empty(Queue)
         Finally
             Process.Start("chattr", "-i " & DropFile).WaitForExit()
         End Try
-        GetType(Global.CSMonitor.CSMonitor).GetMethod("TimerTick", Flags).Invoke(Monitor, {Nothing, Nothing})
+        Tick.Invoke(Monitor, {Nothing, Nothing})
         Assert.Equal({"PC5", "PC6"}, Queue.Cast(Of String)().ToArray())
     End Sub
 
