@@ -330,18 +330,16 @@ Module modSQL
 
 
     ''' <summary>
-    ''' Returns the text after the first "=" of the first ";" segment. For example,
-    ''' "Server=db1;Database=x" gives "db1". The server entry must come first. A first segment
-    ''' without "=" throws.
+    ''' Returns the host of the connection string's Data Source (or Server) entry, without an
+    ''' instance name or port. For example, "Database=x;Server=db1\SQLEXPRESS,1433" gives "db1".
     ''' </summary>
     Private Function GetDBServerName(ByVal CS As String) As String
 
         GetDBServerName = ""
 
         Try
-            Dim ASPs() As String = Split(CS, ";")
-            Dim Temp() As String = Split(ASPs(0), "=")
-            Dim Temp2 As String = Temp(1)
+            Dim Temp() As String = Split(New SqlConnectionStringBuilder(CS).DataSource, ",")
+            Dim Temp2 As String = Split(Temp(0), "\")(0)
             GetDBServerName = Temp2
         Catch ex As Exception
             Throw New Exception("Error obtaining server name from connection string :" & ex.Message)

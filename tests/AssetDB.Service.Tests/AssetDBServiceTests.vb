@@ -41,4 +41,25 @@ Public Class AssetDBServiceTests
         Assert.Equal("0", CStr(Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\AssetDB Service\Parameters").GetValue("ScanNow")))
     End Sub
 
+    ' The logged on user is written by AssetCommand, which first checks the server of the connect string. A server
+    ' entry that comes second and names its port is still that server.
+    <Fact>
+    Public Sub LoggedOnIsWrittenWhenTheServerEntryNamesAPort()
+        Dim Computer As String = "SVC-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim ConnectString As String = "Data Source=127.0.0.1;Initial Catalog=CompulsionAsset;User Id=sa;Password=AssetDB1!;"
+        Using Cn As New Data.SqlClient.SqlConnection(ConnectString)
+            Cn.Open()
+            Call New Data.SqlClient.SqlCommand("Insert into Asset (Computer, PreDomainName) values ('" & Computer & "', '" & Computer & "')", Cn).ExecuteNonQuery()
+        End Using
+        Dim ModSQL As Type = GetType(Global.AssetDB.Service.AssetDBService).Assembly.GetType("AssetDB.Service.modSQL")
+        ModSQL.GetField("ConnectString").SetValue(Nothing, "Initial Catalog=CompulsionAsset;Server=127.0.0.1,1433;User Id=sa;Password=AssetDB1!;")
+
+        ModSQL.GetMethod("AssetCommand").Invoke(Nothing, {"Update Asset Set LoggedOn = @p0 Where PreDomainName = @p1", New Object() {"DOMAIN\user", Computer}})
+
+        Using Cn As New Data.SqlClient.SqlConnection(ConnectString)
+            Cn.Open()
+            Assert.Equal("DOMAIN\user", New Data.SqlClient.SqlCommand("Select LoggedOn from Asset where Computer = '" & Computer & "'", Cn).ExecuteScalar())
+        End Using
+    End Sub
+
 End Class
