@@ -41,14 +41,14 @@ Public Class ClassDirectory
                             Next
                             _Files = System.IO.Directory.GetFiles(SourcePath, "*.*", System.IO.SearchOption.TopDirectoryOnly)
                             For Each _File In _Files
-                                ' A failed copy is skipped silently, so the remaining files
-                                ' are still attempted.
+                                ' A failed copy stops the copy with its error.
                                 Try
                                     RaiseEvent DirectoryProgress(Computer, "Copying File : " & _File & " : " & "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), Color.LightBlue)
                                     ' The True argument overwrites a file that already exists
                                     ' at the destination.
                                     System.IO.File.Copy(_File, "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), True)
                                 Catch _ex As Exception
+                                    Throw New Exception("Error copying file : " & _File & " : " & _ex.Message)
                                 End Try
                             Next
                         Else
@@ -67,6 +67,7 @@ Public Class ClassDirectory
                                     RaiseEvent DirectoryProgress(Computer, "Copying File : " & _File & " : " & "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), Color.LightBlue)
                                     System.IO.File.Copy(_File, "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), True)
                                 Catch _ex As Exception
+                                    Throw New Exception("Error copying file : " & _File & " : " & _ex.Message)
                                 End Try
                             Next
                         End If
@@ -77,12 +78,12 @@ Public Class ClassDirectory
                                 RaiseEvent DirectoryProgress(Computer, "Copying File : " & _File & " : " & "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), Color.LightBlue)
                                 System.IO.File.Copy(_File, "\\" & Computer & "\" & DestinationPath & "\" & GetFileName(_File), True)
                             Catch _ex As Exception
+                                Throw New Exception("Error copying file : " & _File & " : " & _ex.Message)
                             End Try
                         Next
                     End If
                 Catch _ex As Exception
-                    ' Any exception from the inner block is replaced by this message.
-                    Throw New Exception("Source Directory (" & SourcePath & ") does not exist")
+                    Throw
                 End Try
             Else
                 Throw New Exception("Source Directory (" & SourcePath & ") does not exist")

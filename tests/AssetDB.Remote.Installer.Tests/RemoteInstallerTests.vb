@@ -111,6 +111,33 @@ Public Class RemoteInstallerTests
         End Try
     End Sub
 
+    ' A Copy Directory step that can't overwrite a file there (it is immutable) stops the package in the failure
+    ' colour with the copy's error, instead of going on.
+    <Fact>
+    Public Sub CopyDirectoryThatCannotCopyAFileFails()
+        Dim Name As String = Package.Replace(" ", "")
+        Dim Source As String = Path.Combine(Path.GetTempPath(), Name)
+        Dim Folder As String = "/" & ThisComputer & "/C$/Temp/" & Name
+        Directory.CreateDirectory(Source)
+        File.WriteAllText(Path.Combine(Source, "a.txt"), "new")
+        Directory.CreateDirectory(Folder)
+        File.WriteAllText(Folder & "/a.txt", "old")
+        Process.Start("chattr", "+i " & Folder & "/a.txt").WaitForExit()
+        AddStep(1, "Copy Directory", "FileSource", Source, "FileDestination", "C$\Temp\" & Name)
+        AddStep(2, "Create Directory", "Directory", "C$\Temp\" & Name & "\step2")
+        Try
+            Run(ThisComputer)
+
+            Dim Last As DataRow = History().Rows.Cast(Of DataRow).Single(Function(R) CInt(R("Colour")) = Color.LightSalmon.ToArgb)
+            Assert.StartsWith("Error in Copy Directory : Error copying file : " & Source, CStr(Last("Response")))
+            Assert.False(Directory.Exists(Folder & "/step2"))
+        Finally
+            Process.Start("chattr", "-i " & Folder & "/a.txt").WaitForExit()
+            Directory.Delete(Folder, True)
+            Directory.Delete(Source, True)
+        End Try
+    End Sub
+
     ' A registry step, a service step and a process step on a stand-in host (tests/hosts, name in /etc/hosts) change
     ' that host; the process step stops the processes of its file name in any case and leaves the others.
     <Fact>
