@@ -40,6 +40,7 @@ Module modEncryption
         If ProtectedBytes Is Nothing Then Return Result
 
         PlainBytes = Unprotect(ProtectedBytes)
+        If PlainBytes Is Nothing Then Return Result
 
         For Each B As Byte In PlainBytes
             Result.Append(Chr(B))

@@ -203,13 +203,17 @@ Public Class MainWindowTests
         Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB").SetValue("Tool10Enabled", "0")
     End Sub
 
-    ' A run-as tool with no password stored shows an empty password, not the one of the tool shown before.
-    <Fact>
-    Public Sub RunAsToolWithoutAPasswordShowsNone()
+    ' A run-as tool with no password stored, or one that can't be unprotected, shows an empty password, not the one
+    ' of the tool shown before.
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub RunAsToolWithoutAPasswordShowsNone(ByVal Unreadable As Boolean)
         Dim Key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Compulsion\AssetDB")
         Key.SetValue("Tool9Program", "ls")
         Key.SetValue("Tool9RunAs", "True")
         Key.DeleteValue("Tool9Password", False)
+        If Unreadable Then Key.SetValue("Tool9Password", New Byte() {1, 2, 3, 4})
         Dim Editor As New frmEditCommands
         Editor.Show()
         Editor.txtPassword.Text = "shown before"
@@ -220,6 +224,7 @@ Public Class MainWindowTests
         Assert.Equal("", Editor.txtPassword.Text)
         Editor.Close()
         Key.SetValue("Tool9RunAs", "False")
+        Key.DeleteValue("Tool9Password", False)
     End Sub
 
     ' Six 0xFF bytes and the MAC sixteen times, sent to the subnet's broadcast address on port 6300.
