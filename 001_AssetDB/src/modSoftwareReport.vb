@@ -340,6 +340,7 @@ NextOne:        Next
                         SBuilder.Append("<table border=""1"" width=""100%"" cellpadding=""1"" cellspacing=""0"" style=""background-color: #f8f8ff"">" & vbCrLf)
                         SBuilder.Append("<tr><td align=""left""><b>Software</b></td><td align=""left""><b>Version</b></td><td align=""left""><b>Install Location</b></td><td align=""left""><b>Product Key</b></td><td align=""left""><b>Registered Company</b></td><td align=""left""><b>Registered User</b></td></tr>" & vbCrLf)
                         sData = CStr(myDataReader(1))
+                        If Microsoft.VisualBasic.Right(sData, 1) <> "^" Then sData = sData & "^"
                         sData = sData & myDataReader(2) & " " & myDataReader(3) & "§" & myDataReader(4) & "§" & myDataReader(5) & "§" & myDataReader(6) & "§§^"
                         'split it by "^" to get each line
                         sArray2 = Split(sData, "^")

@@ -12,7 +12,8 @@ Public Class ToolsTests
     End Sub
 
     ' Three computers with one program, two licences; a program hidden from reports is left out; the filter keeps
-    ' only the programs named in it, on the computers the main window's filter names.
+    ' only the programs named in it, on the computers the main window's filter names. A list without its last "^"
+    ' still gives the operating system its own row on the computer's page.
     <Fact>
     Public Sub SoftwareReportCountsInstallsAgainstLicences()
         Dim Temp As String = Environ("TEMP")
@@ -22,7 +23,7 @@ Public Class ToolsTests
         SingleCommand("Delete from SoftwareList where SoftwareName like 'SwRpt %'")
         For i As Integer = 1 To 3
             SingleCommand("Insert into Asset (Computer, OS) values ('SWRPT-PC" & i & "', 'Windows 10')")
-            SingleCommand("Insert into Software (SoftComputer, Software) values ('SWRPT-PC" & i & "', 'SwRpt Editor§1.0§C:\Editor§§§^SwRpt Hidden§§§§§^')")
+            SingleCommand("Insert into Software (SoftComputer, Software) values ('SWRPT-PC" & i & "', 'SwRpt Editor§1.0§C:\Editor§§§^SwRpt Hidden§§§§§" & If(i < 3, "^", "") & "')")
         Next
         SingleCommand("Insert into SoftwareList (SoftwareName, SoftwareVersion, Approval, Licenced, LicenceCount, ShowInReport, InstallCount) values ('SwRpt Editor', '1.0', 0, 1, 2, 1, 3)")
         SingleCommand("Insert into SoftwareList (SoftwareName, SoftwareVersion, Approval, Licenced, LicenceCount, ShowInReport, InstallCount) values ('SwRpt Hidden', '', 0, 0, 0, 0, 3)")
@@ -36,6 +37,7 @@ Public Class ToolsTests
         Assert.DoesNotContain("SwRpt Hidden", Report)
         Assert.DoesNotContain("Windows 10", Report)
         Assert.Contains("SWRPT-PC2", File.ReadAllText(Path.Combine(Temp, "CSAssetDB", "ComputerList.html")))
+        Assert.Contains("<tr><td align=""left"">Windows 10 </td>", File.ReadAllText(Path.Combine(Temp, "CSAssetDB", "SWRPT-PC3.html")))
 
         ' The main window's computer filter holds for each of several software names.
         Formx.txtFilter.Text = "SWRPT-PC2"
