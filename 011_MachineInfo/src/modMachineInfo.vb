@@ -1292,7 +1292,7 @@ Module modMachineInfo
             Else
 
 
-                MsgBox(ex.Message)
+                ReportScanError(Scan.Computer, Scan.IPAddress, "Error Retrieving Bitlocker Status", ex.Message, "", Scan)
             End If
         Finally
             'Garbage Collection
